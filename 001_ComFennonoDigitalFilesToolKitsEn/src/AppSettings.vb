@@ -593,10 +593,10 @@ Public Class myXmlResolver
         ' Only absolute file URIs are accepted; http and other schemes fall through to the
         ' exception.
         If resolved IsNot Nothing AndAlso resolved.IsAbsoluteUri AndAlso resolved.IsFile Then
-            ' The trailing backslash stops a sibling folder with the same prefix from matching:
+            ' The trailing separator stops a sibling folder with the same prefix from matching:
             ' with basePath C:\dtd\, the path C:\dtd2\a.dtd fails. GetFullPath also collapses ".."
             ' segments first, so a path climbing out of the folder fails the prefix test.
-            Dim basePath As String = System.IO.Path.GetFullPath(_dtdPath + "\")
+            Dim basePath As String = System.IO.Path.GetFullPath(_dtdPath.Replace("\"c, System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar)
             Dim fullPath As String = System.IO.Path.GetFullPath(resolved.LocalPath)
             If fullPath.StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
                 Return resolved

@@ -258,6 +258,27 @@ Public Class DataNode
             Return _dataNodes
         End Get
     End Property
+
+    '將此節點與子節點轉成 TreeView 的節點
+    Public Sub makeTree(tv As TreeView)
+        tv.Nodes.Add(makeTreeNode())
+    End Sub
+    Private Function makeTreeNode() As TreeNode
+        Dim tn As TreeNode
+        If TypeOf Me Is FlowNodeDataNode Then
+            tn = New FlowNodeTreeNode(DirectCast(Me, FlowNodeDataNode))
+        ElseIf TypeOf Me Is ScanPageGroupDataNode Then
+            tn = New ScanPageGroupTreeNode(DirectCast(Me, ScanPageGroupDataNode))
+        ElseIf TypeOf Me Is AttachmentDataNode Then
+            tn = New FileTreeNode(_Text, _xMLFile.filePath & "\" & _Text)
+        Else
+            tn = New TreeNode(_Text)
+        End If
+        For Each child As DataNode In _dataNodes
+            tn.Nodes.Add(child.makeTreeNode())
+        Next
+        Return tn
+    End Function
 End Class
 
 Public Class FlowNodeDataNode

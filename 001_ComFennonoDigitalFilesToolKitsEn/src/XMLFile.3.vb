@@ -7,11 +7,11 @@ Imports Com.Fennono.DigitalFilesToolKits.BusinessLogic
 Partial Public Class XMLFile
     Private _ocspChecked As Boolean
     Private _signChecked As Boolean
-    Private _xMLFile驗證結果 As Com.Fennono.DigitalFilesToolKits.Enu.XMLFile驗證結果
+    Private _xMLFile驗證結果 As EnumModule.XMLFile驗證結果
     Private _crs() As Cert
     Private _xmlDocument As XmlDocument
     Private _XmlSignatureNodeCollection As XmlSignatureNodeCollection
-    Private _簽核點定義清單 As Com.Fennono.DigitalFilesToolKits.BusinessLogic.SignNodeCollection
+    Private _簽核點定義清單 As SignNodeCollection
 
     '暫存串流
     Private _sp As BaseStreamProvider
@@ -86,7 +86,7 @@ Partial Public Class XMLFile
                         If (diChkRst.Errs.Count + diChkRst.SchemaErrs.Count) > 0 Then
                             ' Result flags are OR-ed, so a DI error adds to earlier flags and
                             ' never clears them.
-                            _xMLFile驗證結果 = _xMLFile驗證結果 Or Com.Fennono.DigitalFilesToolKits.Enu.XMLFile驗證結果.文書本文檔錯誤
+                            _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.文書本文檔錯誤
                             DI錯誤集合.Add(fileN, diChkRst)
                         End If
                     End If
@@ -95,15 +95,6 @@ Partial Public Class XMLFile
             End If
         End If
     End Sub
-    Private Shared Function IsInsideFolder(baseDir As String, filePath As String) As Boolean
-        Dim root As String = System.IO.Path.GetFullPath(baseDir)
-        ' The trailing separator keeps "C:\pkg" from matching "C:\pkg2\a.di", which a bare prefix
-        ' test would accept.
-        If Not root.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) Then
-            root += System.IO.Path.DirectorySeparatorChar
-        End If
-        Return System.IO.Path.GetFullPath(filePath).StartsWith(root, StringComparison.OrdinalIgnoreCase)
-    End Function
     Public Function makeFlowSteps() As List(Of DataNode)
         Dim retVal As New List(Of DataNode)
 
@@ -197,7 +188,7 @@ Partial Public Class XMLFile
                 ' A Cert without an X509Certificate sets the certificate-error flag and gets a
                 ' message.
                 If _crs(i).X509Certificate Is Nothing Then
-                    _xMLFile驗證結果 = _xMLFile驗證結果 Or Com.Fennono.DigitalFilesToolKits.Enu.XMLFile驗證結果.憑證錯誤
+                    _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.憑證錯誤
                     _crs(i).Message = "憑證不存在"
                 End If
 
@@ -219,7 +210,7 @@ Partial Public Class XMLFile
         For i As Integer = 0 To signatureNodes.Count - 1
             Dim xmlSignatureNode As New XmlSignatureNode(signatureNodes(i), _sp)
             If (xmlSignatureNode.isValid = False) Then
-                _xMLFile驗證結果 = _xMLFile驗證結果 Or Com.Fennono.DigitalFilesToolKits.Enu.XMLFile驗證結果.簽章錯誤
+                _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.簽章錯誤
             End If
             _XmlSignatureNodeCollection.Add(xmlSignatureNode)
         Next

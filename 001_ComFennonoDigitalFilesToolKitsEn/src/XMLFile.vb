@@ -64,7 +64,7 @@ Partial Public Class XMLFile
 
         '先檢查XmlType及si
         Try
-            Dim xs As New Xml.XmlDocument
+            Dim xs As New XmlDocument
             xs.XmlResolver = Nothing
             xs.Load(fileName)
             Dim RootName = xs.DocumentElement.Name.ToUpper
@@ -111,10 +111,10 @@ Partial Public Class XMLFile
                                 For i As Integer = 0 To Params.Count - 1
                                     If (i = 0) Then
                                         Dim ConnectionString = "Provider=microsoft.jet.oledb.4.0;Data Source=" + System.AppDomain.CurrentDomain.BaseDirectory + "\Datas\log2.mdb"
-                                        Dim connection = New System.Data.OleDb.OleDbConnection(ConnectionString)
+                                        Dim connection = DataAcess.CommonDB.CreateConnection(ConnectionString)
                                         connection.Open()
-                                        Dim COMMAND As New System.Data.OleDb.OleDbCommand("SELECT * FROM Orgs", connection)
-                                        Dim READER As System.Data.OleDb.OleDbDataReader = COMMAND.ExecuteReader
+                                        Dim COMMAND = connection.CreateCommand() : COMMAND.CommandText = "SELECT * FROM Orgs"
+                                        Dim READER = COMMAND.ExecuteReader
                                         Dim 機關代碼array As New stringCollection
                                         While READER.Read
                                             Try

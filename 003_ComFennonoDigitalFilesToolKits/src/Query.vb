@@ -12,7 +12,7 @@ Public Class Query
         End If
         
         Dim ds As New DataSet1()
-        Dim cnn As OleDbConnection = New OleDbConnection(configuration.連結字串)
+        Dim cnn = CommonDB.CreateConnection(configuration.連結字串)
 
         Dim sqlCmm As New StringBuilder(String.Format("Select Files.FileName,Files.CheckDate,Files.ErrorMessage FROM Files INNER JOIN Orgs ON Files.OrgID = Orgs.OrgID Where Files.CheckDate >= #{0}# and Files.CheckDate <= #{1}#", dateTimePickerStart.Value.ToShortDateString(), dateTimePickerEnd.Value.ToShortDateString()))
 
@@ -28,14 +28,14 @@ Public Class Query
                 sqlCmm.Append(" and Files.ErrorMessage <> '無錯誤'")
         End Select
 
-        Dim cm As New OleDbCommand(sqlCmm.ToString(), cnn)
+        Dim cm As Object = cnn.CreateCommand() : cm.CommandText = sqlCmm.ToString()
         If Not textBoxOrgan.Text.Equals(String.Empty) Then
             ' OLE DB binds ? by position, so this name is not used; the parameter is added under
             ' the same test as the like clause so the two always match.
             cm.Parameters.AddWithValue("@OrgFullName", "%" & textBoxOrgan.Text & "%")
         End If
         cnn.Open()
-        Dim rd As OleDbDataReader = cm.ExecuteReader()
+        Dim rd = cm.ExecuteReader()
         While rd.Read()
             Dim dr As DataRow = ds.Tables(0).NewRow()
             dr("FileName") = rd("FileName").ToString()
