@@ -77,6 +77,7 @@ Public Module EnumModule
         編碼錯誤 = 16384
         檔案路徑錯誤 = 32768
         文書本文檔錯誤 = 65536
+        解壓縮失敗 = 131072
     End Enum
 
     ''' <summary>
@@ -105,6 +106,7 @@ Public Module EnumModule
         ENVE_WAITADD
         ENVE_WAITSIGN
         ENVE_FULL
+        PreparingUpLoad
     End Enum
 
     'Err Info
@@ -131,7 +133,32 @@ Public Module EnumModule
         PrintOk1   '報表列印成功，請至預設位置查看!!
         StatisOk   '統計完畢。
         CodeInUsed   'Code已使用
+        遺失外部檔案
+        簽章資料未正確
+        文書資料未正確
+        外部檔案資料未正確
+        雜湊值資料未正確
+        雜湊值資料未計算
+        XML值未ENCODING
+        驗章失敗
+        時間戳得TOKEN資料不正確
+        系統無此功能
 
+    End Enum
+
+    '檢測項目
+    <Flags()>
+    Public Enum XMLVerifyItems
+        格式錯誤 = 1
+        違反保存原則 = 2
+        簽章錯誤 = 4
+        文件型別未設定 = 32
+        檔案雜湊錯誤 = 64
+        遺失外部檔案 = 128
+        檔案格式不符 = 256
+        不是XML檔 = 1024
+        不是數位封裝檔XML檔 = 2048
+        驗簽前解密失敗 = 8192
     End Enum
 
     Public Enum VerifyState

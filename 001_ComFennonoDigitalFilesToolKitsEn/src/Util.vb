@@ -402,10 +402,10 @@ Public Class Util
             End If
             xmlNodeList = doc.GetElementsByTagName("檔案類別")              '電子檔案類型
             If xmlNodeList.Count > 0 Then
-                If xmlNodeList(0).Attributes.Item("代碼").Value = "2" Then
+                If xmlNodeList(0).Attributes("代碼").Value = "2" Then
                     GetEnveFileType = EnumModule.EnumEnveFileType.EnveElecFile '電子檔案
                     Exit Try
-                ElseIf xmlNodeList(0).Attributes.Item("代碼").Value = "1" Then
+                ElseIf xmlNodeList(0).Attributes("代碼").Value = "1" Then
                     GetEnveFileType = EnumModule.EnumEnveFileType.EnveElecPhoto '電子檔案影像檔
                     Exit Try
                 End If
@@ -498,10 +498,10 @@ Public Class Util
             'SignedInfo
             Dim osrc As String = srcNode.OuterXml
             '指定的Canonical演算法
-            Dim sCang As String = srcCNode.Attributes.Item("Algorithm").Value.ToString()
+            Dim sCang As String = srcCNode.Attributes("Algorithm").Value.ToString()
             Dim sSig As String = GetSubNodeWithName(argNode, "SignatureValue").InnerText
             Dim sCert As String = certContNode.InnerText
-            Dim sSan As String = srcSNode.Attributes.Item("Algorithm").Value.ToString()
+            Dim sSan As String = srcSNode.Attributes("Algorithm").Value.ToString()
 
             '檢查canonical演算法與加簽演算法
             If sCang.ToUpper <> "HTTP://WWW.W3.ORG/TR/2001/REC-XML-C14N-20010315" Then
@@ -576,7 +576,7 @@ Public Class Util
         '比對指定Hash是否與MIS雜湊值函數所運算的Hash結果是否相同
         'if ture 傳回null
         'if false 傳回 string(){URI名稱, 說明}
-        Dim strUri As String = argNode.Attributes.Item("URI").Value.ToString
+        Dim strUri As String = argNode.Attributes("URI").Value.ToString
         '實體檔案
         If strUri.StartsWith("#") = False Then
             Dim iLast As Integer = m_strEnveFilePath.LastIndexOf("\")
@@ -596,7 +596,7 @@ Public Class Util
             '比對指定Hash是否與MIS雜湊值函數所運算的Hash結果是否相同
             Dim DigestMethodNode As XmlNode = GetSubNodeWithName(argNode, "DigestMethod")
             Dim DigestValueNode As XmlNode = GetSubNodeWithName(argNode, "DigestValue")
-            Dim sAlgo As String = DigestMethodNode.Attributes.Item("Algorithm").Value.ToString
+            Dim sAlgo As String = DigestMethodNode.Attributes("Algorithm").Value.ToString
             Dim sHash As String = DigestValueNode.InnerText
             If sAlgo.ToUpper <> "HTTP://WWW.W3.ORG/2000/09/XMLDSIG#SHA1" Then
                 Return New String() {strUri, "封裝檔中指定外部檔案雜湊演算法不正確"}
@@ -622,7 +622,7 @@ Public Class Util
                     '比對指定Hash是否與MIS雜湊值函數所運算的Hash結果是否相同
                     Dim DigestMethodNode As XmlNode = GetSubNodeWithName(argNode, "DigestMethod")
                     Dim DigestValueNode As XmlNode = GetSubNodeWithName(argNode, "DigestValue")
-                    Dim sAlgo As String = DigestMethodNode.Attributes.Item("Algorithm").Value.ToString
+                    Dim sAlgo As String = DigestMethodNode.Attributes("Algorithm").Value.ToString
                     If sAlgo.ToUpper <> "HTTP://WWW.W3.ORG/2000/09/XMLDSIG#SHA1" Then
                         Return New String() {strUri, "封裝檔中指定雜湊演算法不正確"}
                     End If
@@ -645,7 +645,7 @@ Public Class Util
         Return Nothing
     End Function
     Public Function ValidFileRef(ByVal argNode As XmlNode, ByVal m_strEnveFilePath As String) As String()
-        Dim strUri As String = argNode.Attributes.Item("URI").Value.ToString
+        Dim strUri As String = argNode.Attributes("URI").Value.ToString
         '實體檔案
         If strUri.StartsWith("#") = False Then
             Dim iLast As Integer = m_strEnveFilePath.LastIndexOf("\")

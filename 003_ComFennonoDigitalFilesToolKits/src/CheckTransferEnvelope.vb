@@ -43,7 +43,7 @@ Public Class CheckTransferEnvelope
             Application.DoEvents()
             Dim tEnvelope As TransferEnvelope = CType(arr6(i), TransferEnvelope)
             ' Any result other than 無誤 counts as an error.
-            If Not tEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無誤 Then
+            If Not tEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無錯誤 Then
                 countTransferErrEnvelopeCheck += 1
             End If
             ' countTransferEnvelopeCheck sums the media envelopes actually loaded, and
@@ -52,14 +52,14 @@ Public Class CheckTransferEnvelope
             countTransferEnvelope += tEnvelope.MediaEnvelopeCount
             For ii As Integer = 0 To tEnvelope.MediaEnvelope.Count - 1
                 Dim mEnvelope As MediaEnvelope = CType(tEnvelope.MediaEnvelope(ii), MediaEnvelope)
-                If Not mEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無誤 Then
+                If Not mEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無錯誤 Then
                     countMediaEnvelopeCheck += 1
                 End If
                 countMediaEnvelope += mEnvelope.ElectronicFileEnvelope.Count
                 countElectronicEnvelope += mEnvelope.ElectronicFileEnvelopeCount
                 For iii As Integer = 0 To mEnvelope.ElectronicFileEnvelope.Count - 1
                     Dim eEnvelope As Entity.XMLFile = CType(mEnvelope.ElectronicFileEnvelope(iii), Entity.XMLFile)
-                    If Not eEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無誤 Then
+                    If Not eEnvelope.xMLFile驗證結果 = Entity.xMLFile驗證結果.無錯誤 Then
                         countElectronicEnvelopeCheck += 1
                     End If
                 Next
@@ -125,7 +125,7 @@ Public Class CheckTransferEnvelope
             Application.DoEvents()
             ' Only files classified as 移轉交封裝 are loaded; other .xml files are skipped.
             Dim fType As 封裝檔類型 = Util.是否為封裝檔(fi(j).FullName)
-            If fType = 封裝檔類型.移轉交封裝 Then
+            If fType = 封裝檔類型.移轉交電子媒體封裝檔格式 Then
                 arr6.Add(New TransferEnvelope(fi(j).FullName, fi(j).DirectoryName, pBarEnve))
                 pBarEnve.PerformStep()
             End If

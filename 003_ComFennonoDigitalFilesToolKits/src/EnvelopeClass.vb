@@ -109,13 +109,13 @@ Public Class EnvelopeClass
         End If
         ' Only these three statuses add a file name; any other status leaves DTDPath as the
         ' folder.
-        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.WaitAdd Then
+        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.ENVE_WAITADD Then
             DTDPath &= enveWait_Add
         End If
-        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.WaitSign Then
+        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.ENVE_WAITSIGN Then
             DTDPath &= enveWait_Sign
         End If
-        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.Complete Then
+        If m_enumStatus = Entity.EnumModule.EnumEnveStatus.ENVE_FULL Then
             DTDPath &= enve_full
         End If
 
@@ -153,7 +153,7 @@ Public Class EnvelopeClass
         tr.Close()
         IO.File.Delete(strTempDoc)
         ' 決定要檢驗哪一些節點是否有數位簽章
-        If Me.GetEnveFileType = Entity.EnumModule.EnumEnveFileType.Electronic Then
+        If Me.GetEnveFileType = Entity.EnumModule.EnumEnveFileType.EnveElecFile Then
             Dim nodeListObject As Xml.XmlNodeList = m_EnveDoc.GetElementsByTagName("簽核點定義")
             For i As Integer = 0 To nodeListObject.Count - 1
                 '// Object 節點下的子節點
@@ -222,16 +222,16 @@ Public Class EnvelopeClass
         ' Compares all text under the first 封裝檔資訊 element, so it must equal one of these four
         ' values exactly.
         If list(0).InnerText = "電子檔案" Then
-            Return Entity.EnumModule.EnumEnveFileType.Electronic
+            Return Entity.EnumModule.EnumEnveFileType.EnveElecFile
         ElseIf list(0).InnerText = "電子影音檔案" Then
-            Return Entity.EnumModule.EnumEnveFileType.Photo
+            Return Entity.EnumModule.EnumEnveFileType.EnveElecPhoto
         ElseIf list(0).InnerText = "正版電子檔" Then
-            Return Entity.EnumModule.EnumEnveFileType.Electronic
+            Return Entity.EnumModule.EnumEnveFileType.EnveElecFile
         ElseIf list(0).InnerText = "正版影像檔" Then
-            Return Entity.EnumModule.EnumEnveFileType.Photo
+            Return Entity.EnumModule.EnumEnveFileType.EnveElecPhoto
         End If
         '其餘封裝檔內容一律視為電子檔案，故將其設為內定值
-        Return Entity.EnumModule.EnumEnveFileType.Electronic
+        Return Entity.EnumModule.EnumEnveFileType.EnveElecFile
     End Function
 
     Private Function IsValidElecFile() As Boolean

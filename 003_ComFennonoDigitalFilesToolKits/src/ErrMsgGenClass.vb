@@ -64,9 +64,9 @@ Friend Class ErrMsgGenClass
         ' ErrName, set to its integer value. Script code can then use the same row index. Only
         ' the members listed here are exposed.
         Dim strScript As String = "<SCRIPT>"
-        strScript += " var " & ErrName.資料不存在.ToString & "=" & CInt(ErrName.資料不存在).ToString & ";"
+        strScript += " var " & ErrName.NoData.ToString & "=" & CInt(ErrName.NoData).ToString & ";"
         strScript += " var " & ErrName.遺失外部檔案.ToString & "=" & CInt(ErrName.遺失外部檔案).ToString & ";"
-        strScript += " var " & ErrName.必要欄位未輸入集合.ToString & "=" & CInt(ErrName.必要欄位未輸入集合).ToString & ";"
+        strScript += " var " & ErrName.UnAllowEmpty.ToString & "=" & CInt(ErrName.UnAllowEmpty).ToString & ";"
 
         strScript += " var " & ErrName.簽章資料未正確.ToString & "=" & CInt(ErrName.簽章資料未正確).ToString & ";"
         strScript += " var " & ErrName.文書資料未正確.ToString & "=" & CInt(ErrName.文書資料未正確).ToString & ";"
@@ -75,14 +75,14 @@ Friend Class ErrMsgGenClass
         strScript += " var " & ErrName.雜湊值資料未計算.ToString & "=" & CInt(ErrName.雜湊值資料未計算).ToString & ";"
         strScript += " var " & ErrName.XML值未ENCODING.ToString & "=" & CInt(ErrName.XML值未ENCODING).ToString & ";"
 
-        strScript += " var " & ErrName.輸入值不合法.ToString & "=" & CInt(ErrName.輸入值不合法).ToString & ";"
+        strScript += " var " & ErrName.InFormatErr1.ToString & "=" & CInt(ErrName.InFormatErr1).ToString & ";"
 
         strScript += " var " & ErrName.驗章失敗.ToString & "=" & CInt(ErrName.驗章失敗).ToString & ";"
         strScript += " var " & ErrName.時間戳得TOKEN資料不正確.ToString & "=" & CInt(ErrName.時間戳得TOKEN資料不正確).ToString & ";"
-        strScript += " var " & ErrName.資料未輸入.ToString & "=" & CInt(ErrName.資料未輸入).ToString & ";"
+        strScript += " var " & ErrName.UnAllowEmpty.ToString & "=" & CInt(ErrName.UnAllowEmpty).ToString & ";"
 
         strScript += " var " & ErrName.系統無此功能.ToString & "=" & CInt(ErrName.系統無此功能).ToString & ";"
-        strScript += " var " & ErrName.取得登錄資料失敗.ToString & "=" & CInt(ErrName.取得登錄資料失敗).ToString & ";"
+        strScript += " var " & ErrName.TimeOut2.ToString & "=" & CInt(ErrName.TimeOut2).ToString & ";"
 
         strScript += "</Script>"
         Return strScript

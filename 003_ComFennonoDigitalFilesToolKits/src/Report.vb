@@ -77,11 +77,11 @@ Public Class XMLFileC
 
                         _XMLFiles.Add(xfc.Item(Index))
                     Case "僅列出成功的檔案"
-                        If xfc.Item(Index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.完全通過 Then
+                        If xfc.Item(Index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.無錯誤 Then
                             _XMLFiles.Add(xfc.Item(Index))
                         End If
                     Case "僅列出失敗的檔案"
-                        If xfc.Item(Index).xMLFile驗證結果 <> EnumModule.XMLFile驗證結果.完全通過 Then
+                        If xfc.Item(Index).xMLFile驗證結果 <> EnumModule.XMLFile驗證結果.無錯誤 Then
                             _XMLFiles.Add(xfc.Item(Index))
                         End If
                 End Select
@@ -101,7 +101,7 @@ Public Class StatisticsC
         For index As Integer = 0 To xfc.Count - 1
             ' Warnings-only counts as passed here, while the "success" filter lists only fully
             ' passed packages. Unzip failures are not skipped, so they count as failed.
-            If xfc.Item(index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.完全通過 Or xfc.Item(index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.只有警告訊息 Then
+            If xfc.Item(index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.無錯誤 Or xfc.Item(index).xMLFile驗證結果 = EnumModule.XMLFile驗證結果.外部檔案不符規定 Then
                 _successed += 1
             Else
                 _failed += 1

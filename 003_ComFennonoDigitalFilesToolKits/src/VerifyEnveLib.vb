@@ -24,7 +24,7 @@ Public Class VerifyEnveLib
         Dim xmlFile As New XMLFile(argEnvePath, False, True, "")
         frmDetailScreen.writeLog("", xmlFile)
         Dim objRetVerify As New RET_VERIFY
-        objRetVerify.bPassVerify = (xmlFile.xMLFile驗證結果 = XMLFile驗證結果.通過)
+        objRetVerify.bPassVerify = (xmlFile.xMLFile驗證結果 = XMLFile驗證結果.無錯誤)
 
         Dim NotPassList As New ArrayList
         Dim NotPassListMsg As New ArrayList
@@ -150,8 +150,8 @@ Public Class VerifyEnveLib
         If objMedia.m_strExceptionMsg.Trim <> "" Then
             objRetVerify.RtnBool = False
             Dim objErrMsg As New ErrMsgClass
-            objErrMsg.SetErrName(ErrName.資料未輸入)
-            objRetVerify.ErrorClass.AddErrorMessage(ErrorLevel.AP_ERR, ErrName.資料未輸入, objErrMsg.ErrType, objErrMsg.ErrCode, String.Format(objErrMsg.ErrMsg, "發生例外:" & objMedia.m_strExceptionMsg), "")
+            objErrMsg.SetErrName(ErrName.UnAllowEmpty)
+            objRetVerify.ErrorClass.AddErrorMessage(ErrorLevel.AP_ERR, ErrName.UnAllowEmpty, objErrMsg.ErrType, objErrMsg.ErrCode, String.Format(objErrMsg.ErrMsg, "發生例外:" & objMedia.m_strExceptionMsg), "")
 
         Else
             ' Empty lists give zero-length arrays.
@@ -177,8 +177,8 @@ Public Class VerifyEnveLib
         If objTransMedia.m_strExceptionMsg.Trim <> "" Then
             objRetVerify.RtnBool = False
             Dim objErrMsg As New ErrMsgClass
-            objErrMsg.SetErrName(ErrName.資料未輸入)
-            objRetVerify.ErrorClass.AddErrorMessage(ErrorLevel.AP_ERR, ErrName.資料未輸入, objErrMsg.ErrType, objErrMsg.ErrCode, String.Format(objErrMsg.ErrMsg, "發生例外:" & objTransMedia.m_strExceptionMsg), "")
+            objErrMsg.SetErrName(ErrName.UnAllowEmpty)
+            objRetVerify.ErrorClass.AddErrorMessage(ErrorLevel.AP_ERR, ErrName.UnAllowEmpty, objErrMsg.ErrType, objErrMsg.ErrCode, String.Format(objErrMsg.ErrMsg, "發生例外:" & objTransMedia.m_strExceptionMsg), "")
 
         Else
             ReDim objRetVerify.arrNotPassList(objTransMedia.arrNotPassItems.Count - 1)

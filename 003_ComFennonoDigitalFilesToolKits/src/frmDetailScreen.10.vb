@@ -332,7 +332,7 @@ Partial Public Class frmDetailScreen
         For i As Integer = 0 To files.Length - 1
             ' DoEvents keeps the form responsive and lets _break change while the scan runs.
             Application.DoEvents()
-            If Entity.Util.是否為封裝檔(files(i).FullName) <> Entity.封裝檔類型.其他 Then
+            If Entity.Util.是否為封裝檔(files(i).FullName) <> Entity.封裝檔類型.不是封裝檔 Then
                 Dim xmlFile As Entity.XMLFile
                 xmlFile = New Entity.XMLFile(files(i).FullName, rbtOCSP_True.Checked, rbtCheckSignature_True.Checked, "")
 

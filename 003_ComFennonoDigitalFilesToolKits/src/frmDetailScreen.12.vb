@@ -494,7 +494,7 @@ Partial Public Class frmDetailScreen
         lblSubMenu2_4.Enabled = True
         btnViewDigitContent.Enabled = True
         ShowInfoMsg("抽樣作業完成後，可進行「產生鑑定報告」作業")
-        RunningState = VerifyState.SampleDone
+        RunningState = VerifyState.Step3
 
     End Sub
 

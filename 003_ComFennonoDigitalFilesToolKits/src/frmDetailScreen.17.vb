@@ -640,7 +640,7 @@ Partial Public Class frmDetailScreen
         For i = 0 To afi.Length - 1
             Application.DoEvents()
             Dim tp = Util.是否為封裝檔(afi(i).FullName)
-            If tp = 封裝檔類型.移轉封裝檔 Then
+            If tp = 封裝檔類型.移轉交電子媒體封裝檔格式 Then
                 arr6.Add(New TransferEnvelope(afi(i).FullName, afi(i).DirectoryName, pBarEnve))
                 pBarEnve.PerformStep()
             End If
@@ -709,7 +709,7 @@ Partial Public Class frmDetailScreen
 
 
     Private Sub btnSampling_Click_1(sender As Object, e As EventArgs) Handles btnSampling.Click
-
+        btnSampling_Click(sender, e)
     End Sub
 
 #Region "執行紀錄:查詢"

@@ -82,7 +82,7 @@ Partial Public Class frmDetailScreen
       If btCreateReportProc(txQueryOutPath.Text) Then
         panelMessage.Visible = False
         ShowInfoMsg("產生鑑定報告完成!")
-        RunningState = Entity.EnumModule.VerifyState.CreateReportDone
+        RunningState = Entity.EnumModule.VerifyState.Finished
       End If
     Else
       ShowInfoMsg("無查詢資料")

@@ -93,20 +93,20 @@ Partial Public Class frmDetailScreen
         ' sends it to Case Else, so it silently stops switching.
         Select Case CType(sender, RadioButton).Name
             Case "rbtAtt4"
-                DTDType = EnumModule.MetaDataDTDFormat.Single
+                DTDType = EnumModule.MetaDataDTDFormat.Att4
                 ' None of the four layouts shows the default start date, so every branch hides it.
                 lblDefaultStartDate.Visible = False
                 txtDefaultStartDate.Visible = False
             Case "rbtAtt7_in_1"
-                DTDType = EnumModule.MetaDataDTDFormat.Single_7
+                DTDType = EnumModule.MetaDataDTDFormat.Att7_in_1
                 lblDefaultStartDate.Visible = False
                 txtDefaultStartDate.Visible = False
             Case "rbtAtt3"
-                DTDType = EnumModule.MetaDataDTDFormat.Simple
+                DTDType = EnumModule.MetaDataDTDFormat.Att3
                 lblDefaultStartDate.Visible = False
                 txtDefaultStartDate.Visible = False
             Case "rbtAtt7_Separate"
-                DTDType = EnumModule.MetaDataDTDFormat.Multi
+                DTDType = EnumModule.MetaDataDTDFormat.Att7_Separate
                 pnlMultiCSV.Visible = True
                 pnlOneCSV.Visible = False
                 lblDefaultStartDate.Visible = False

@@ -55,7 +55,7 @@ Partial Public Class frmDetailScreen
 
             ' This writes the defaults filled in above back to the exe config. RefreshSection
             ' makes later ConfigurationManager reads see the saved values rather than cached ones.
-            config.Save(ConfigurationSaveMode.Modified)
+            config.Save(ConfigurationSaveMode.Full)
             ConfigurationManager.RefreshSection("appSettings")
 
             ' The resolver is built from the bundled DTD folder, not from CustomDTDPath.
@@ -167,7 +167,7 @@ Partial Public Class frmDetailScreen
                 lblSubMenu2_3.Enabled = False
                 lblSubMenu2_4.Enabled = False
 
-                RunningState = EnumModule.VerifyState.未檢核
+                RunningState = EnumModule.VerifyState.None
 
                 Menu1_Init()
             Case 3

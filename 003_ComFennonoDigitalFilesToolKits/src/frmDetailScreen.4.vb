@@ -36,7 +36,7 @@ Partial Public Class frmDetailScreen
         PictureBox1.Image = My.Resources.Resources.banner_02
         ' The confirmation box appears only when the state is not initial, because OrElse
         ' short-circuits. Answering Yes discards the plan, the paths and the collected file lists.
-        If Me.RunningState = EnumModule.VerifyState.initial OrElse (MsgBox("是否重新進行技術鑑定作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
+        If Me.RunningState = EnumModule.VerifyState.None OrElse (MsgBox("是否重新進行技術鑑定作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
             Me.InitDdl()
             Call SetPdesYearInfo()
             Me.GetEnvironment()
@@ -145,7 +145,7 @@ Partial Public Class frmDetailScreen
         pnlSubMenu1_1Content.Visible = False
         ' The same reset as the menu-level click. It also restores the sampling defaults and drops
         ' SamplingDT, so earlier sampling results never carry over into a new import.
-        If Me.RunningState = EnumModule.VerifyState.initial OrElse (MsgBox("是否重新進行技術鑑定作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
+        If Me.RunningState = EnumModule.VerifyState.None OrElse (MsgBox("是否重新進行技術鑑定作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
             Me.InitDdl()
             Me.GetEnvironment()
             Call SetPdesYearInfo()
@@ -182,7 +182,7 @@ Partial Public Class frmDetailScreen
         Dim verifyLib As New VerifyEnveLib()
         ' Without a prompt, only the Import state runs validation. Any other state needs the user
         ' to confirm a rerun.
-        If Me.RunningState = EnumModule.VerifyState.Import OrElse (MsgBox("是否重新進行電子檔案封裝檔有效性檢查？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
+        If Me.RunningState = EnumModule.VerifyState.Step1 OrElse (MsgBox("是否重新進行電子檔案封裝檔有效性檢查？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
             lblSubMenu2_3.Enabled = True
             Call SetPdesYearInfo()
             If VerifyDocValidation(EnvelopeDT, verifyLib) = True Then
@@ -190,7 +190,7 @@ Partial Public Class frmDetailScreen
                 ShowInfoMsg("有效性檢查完成，可進行「清查抽樣作業」")
                 ' The state moves to CheckFile only when validation succeeds, so a failed check
                 ' leaves the next step gated by the prompt.
-                Me.RunningState = EnumModule.VerifyState.CheckFile
+                Me.RunningState = EnumModule.VerifyState.Step2
             End If
         End If
 
@@ -203,7 +203,7 @@ Partial Public Class frmDetailScreen
         pnlSubMenu2_3Content.Visible = True
         ' From the CheckFile state, sampling starts fresh without a prompt. A confirmed rerun
         ' clears the previous sample and disables report generation until sampling is done again.
-        If Me.RunningState = EnumModule.VerifyState.CheckFile OrElse (MsgBox("是否重新進行清查抽樣作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
+        If Me.RunningState = EnumModule.VerifyState.Step2 OrElse (MsgBox("是否重新進行清查抽樣作業？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
             Me.rbType33.Checked = True
             Me.rbAll1.Checked = True
             Me.rbRtype11.Checked = True
@@ -225,7 +225,7 @@ Partial Public Class frmDetailScreen
     Private Sub lblSubMenu2_4_Click(sender As Object, e As EventArgs) Handles lblSubMenu2_4.Click
         pnlSubMenu1_1Content.Visible = False
         ' Without a prompt, only the Sampling state generates the report.
-        If Me.RunningState = EnumModule.VerifyState.Sampling OrElse (MsgBox("是否重新產生鑑定報告？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
+        If Me.RunningState = EnumModule.VerifyState.Step3 OrElse (MsgBox("是否重新產生鑑定報告？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
             If CheckBeforeShow() = True Then
                 Me.Cursor = Cursors.WaitCursor
                 ' The history table is written to HistoryDT.xml in the startup folder before the
@@ -238,7 +238,7 @@ Partial Public Class frmDetailScreen
                     ShowInfoMsg("產生鑑定報告完成!")
                     ' The state advances to GenerateReport only when btCreateReportProc returns
                     ' True.
-                    Me.RunningState = EnumModule.VerifyState.GenerateReport
+                    Me.RunningState = EnumModule.VerifyState.Finished
                 End If
                 Me.Cursor = Cursors.Default
             End If
@@ -345,7 +345,7 @@ Partial Public Class frmDetailScreen
             Dim MetaDataProcess As New MetaDataProcess(txtOrgNo.Text.Trim, txtOrgName.Text.Trim, txtDefaultStartDate.Text.Trim, MetaDataFileType, DTDType, MappingRule, txtDigitFilePath.Text.Trim,
                                                        IIf(rbPaperFile.Checked, "1", "2"), txtDOrgNo.Text.Trim, txtDOrgName.Text.Trim)
             MetaDataProcess.Log = log
-            If MappingRule = EnumModule.DigitFileFolderMappingRule.UserDefined Then MetaDataProcess.MappingResult = Me.UserDefined_MappingResult
+            If MappingRule = EnumModule.DigitFileFolderMappingRule.FollowUserDefined Then MetaDataProcess.MappingResult = Me.UserDefined_MappingResult
 
             If File.Exists(Application.StartupPath & "\" & My.Settings.DTDSchemaFile) Then
                 ' All the work runs on the UI thread. DoEvents and panelMessage.Update let the new
@@ -380,7 +380,7 @@ Partial Public Class frmDetailScreen
             Select Case MetaDataFileType
                 Case EnumModule.MetaDataFileFormat.XML
                     Select Case DTDType
-                        Case EnumModule.MetaDataDTDFormat.NANA, EnumModule.MetaDataDTDFormat.NAA, EnumModule.MetaDataDTDFormat.NAH
+                        Case EnumModule.MetaDataDTDFormat.Att4, EnumModule.MetaDataDTDFormat.Att7_in_1, EnumModule.MetaDataDTDFormat.Att3
                             ' Only the XML all-in-one reader is given the default start date; the
                             ' CSV reader is not.
                             If MetaDataProcess.ReadXmlMetaDataToDS1(txtMetaDataAllinOnePath.Text.Trim, strDefaultStartDate) = False Then
@@ -389,7 +389,7 @@ Partial Public Class frmDetailScreen
                                 ShowInfoMsg("讀取詮釋資料(" & txtMetaDataAllinOnePath.Text.Trim & ")發生錯誤：" & MetaDataProcess.GetErrorMsg)
                                 Return
                             End If
-                        Case EnumModule.MetaDataDTDFormat.NS
+                        Case EnumModule.MetaDataDTDFormat.Att7_Separate
                             If MetaDataProcess.ReadXmlMetaDataToDS(txtMetaDataCasePath.Text.Trim, txtMetaDataDocPath.Text.Trim) = False Then
                                 log.AddLog("讀取詮釋資料(" & txtMetaDataCasePath.Text.Trim & "," & txtMetaDataDocPath.Text.Trim & ")發生錯誤：" & MetaDataProcess.GetErrorMsg)
                                 Me.Cursor = Cursors.Default
@@ -399,14 +399,14 @@ Partial Public Class frmDetailScreen
                     End Select
                 Case EnumModule.MetaDataFileFormat.CSV
                     Select Case DTDType
-                        Case EnumModule.MetaDataDTDFormat.NANA, EnumModule.MetaDataDTDFormat.NAA, EnumModule.MetaDataDTDFormat.NAH
+                        Case EnumModule.MetaDataDTDFormat.Att4, EnumModule.MetaDataDTDFormat.Att7_in_1, EnumModule.MetaDataDTDFormat.Att3
                             If MetaDataProcess.ReadCsvMetaDataToDS(txtMetaDataAllinOnePath.Text.Trim) = False Then
                                 log.AddLog("讀取詮釋資料(" & txtMetaDataAllinOnePath.Text.Trim & ")發生錯誤：" & MetaDataProcess.GetErrorMsg)
                                 Me.Cursor = Cursors.Default
                                 ShowInfoMsg("讀取詮釋資料(" & txtMetaDataAllinOnePath.Text.Trim & ")發生錯誤：" & MetaDataProcess.GetErrorMsg)
                                 Return
                             End If
-                        Case EnumModule.MetaDataDTDFormat.NS
+                        Case EnumModule.MetaDataDTDFormat.Att7_Separate
                             If MetaDataProcess.ReadCsvMetaDataToDS(txtMetaDataCasePath.Text.Trim, txtMetaDataDocPath.Text.Trim) = False Then
                                 log.AddLog("讀取詮釋資料(" & txtMetaDataCasePath.Text.Trim & "," & txtMetaDataDocPath.Text.Trim & ")發生錯誤：" & MetaDataProcess.GetErrorMsg)
                                 Me.Cursor = Cursors.Default

@@ -93,14 +93,14 @@ Partial Public Class frmDetailScreen
         ' DTD types 0, 1 and 3 use one combined metadata file. Type 2 needs separate case and
         ' document files.
         Select Case DTDType
-            Case Entity.EnumModule.MetaDataDTDFormat.Address_DTD_0, Entity.EnumModule.MetaDataDTDFormat.Address_DTD_1, Entity.EnumModule.MetaDataDTDFormat.Address_DTD_3
+            Case Entity.EnumModule.MetaDataDTDFormat.Att4, Entity.EnumModule.MetaDataDTDFormat.Att7_in_1, Entity.EnumModule.MetaDataDTDFormat.Att3
                 If strMetaDataAllinOnePath = "" Then
                     strCheckErrMsgResult &= "「詮釋資料路徑」不可為空白" & Chr(10)
                 ElseIf Not IO.File.Exists(strMetaDataAllinOnePath) Then
                     strCheckErrMsgResult &= "指定「詮釋資料路徑」不存在" & Chr(10)
                 Else
                     'DTD_0.2 之 XML 檢核
-                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML_File Then
+                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML Then
                         log.WriteLog(New String("=", 100))
                         log.AddLog("檢核詮釋資料格式開始")
                         baseXmlValidator.Validate(strMetaDataAllinOnePath, ValidationType.None)
@@ -111,14 +111,14 @@ Partial Public Class frmDetailScreen
                     End If
                 End If
 
-            Case Entity.EnumModule.MetaDataDTDFormat.Address_DTD_2
+            Case Entity.EnumModule.MetaDataDTDFormat.Att7_Separate
                 If strMetaDataCasePath = "" Then
                     strCheckErrMsgResult &= "「詮釋資料路徑(案卷)」不可為空白" & Chr(10)
                 ElseIf Not IO.File.Exists(strMetaDataCasePath) Then
                     strCheckErrMsgResult &= "指定「詮釋資料路徑(案卷)」不存在" & Chr(10)
                 Else
                     'DTD_0.3 之 XML 檢核
-                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML_File Then
+                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML Then
                         log.WriteLog(New String("=", 100))
                         log.AddLog("檢核詮釋資料格式開始")
                         baseXmlValidator.Validate(strMetaDataCasePath, ValidationType.None)
@@ -149,7 +149,7 @@ Partial Public Class frmDetailScreen
                     strCheckErrMsgResult &= "指定「詮釋資料路徑(案件)」不存在" & Chr(10)
                 Else
                     'DTD_0.3 之 XML 檢核
-                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML_File Then
+                    If MetaDataFileType = EnumModule.MetaDataFileFormat.XML Then
                         log.WriteLog(New String("=", 100))
                         log.AddLog("檢核詮釋資料格式開始")
                         baseXmlValidator.Validate(strMetaDataDocPath, ValidationType.None)
@@ -178,11 +178,11 @@ Partial Public Class frmDetailScreen
         ' Neither radio selected means the user-made table. Parse problems go to the log, not to
         ' the message box.
         If rbtDocNo.Checked Then
-            MappingRule = EnumModule.DigitFileFolderMappingRule.DocNo
+            MappingRule = EnumModule.DigitFileFolderMappingRule.FollowDocNo
         ElseIf rbtFileNo.Checked Then
-            MappingRule = EnumModule.DigitFileFolderMappingRule.FileNo
+            MappingRule = EnumModule.DigitFileFolderMappingRule.FollowFileNo
         Else
-            MappingRule = EnumModule.DigitFileFolderMappingRule.UserDefined
+            MappingRule = EnumModule.DigitFileFolderMappingRule.FollowUserDefined
 
             If strUserDefinedPath = "" Then
                 strCheckErrMsgResult &= "「依使用者自建之對照表檔案」不可為空白" & Chr(10)
@@ -543,7 +543,7 @@ Partial Public Class frmDetailScreen
             ' Issuer checks run only when a concrete type is requested and the setting enables
             ' them. Spaces are removed from the issuer first, so a spaced issuer name still
             ' matches by substring.
-            If certType <> CertUtil.憑證類型.Null And AppSettings.evnelopCheckCertType Then
+            If certType <> CertUtil.憑證類型.ANY And AppSettings.evnelopCheckCertType Then
                 Dim certificateIssuer As String = returnCert.Issuer.Replace(" ", "")
                 If certType = CertUtil.憑證類型.GCA Then
                     ' For GCA, an issuer naming the test authority is accepted as well.

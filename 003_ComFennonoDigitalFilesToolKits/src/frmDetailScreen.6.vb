@@ -117,7 +117,7 @@ Partial Public Class frmDetailScreen
             _XMLFileCollection.Clear()
         End If
 
-        If Util.是否為封裝檔(pfileName) <> 封裝檔類型.非封裝檔 Then
+        If Util.是否為封裝檔(pfileName) <> 封裝檔類型.不是封裝檔 Then
             Dim xf As New XMLFile(pfileName, rbtOCSP_True.Checked, rbtCheckSignature_True.Checked, "")
             writeLog("", xf)
             _XMLFileCollection.Add(xf)
@@ -133,7 +133,7 @@ Partial Public Class frmDetailScreen
         Dim directory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path)
         Dim cFiles As System.IO.FileInfo() = directory.GetFiles("*.xml")
         For j As Integer = 0 To cFiles.Length - 1
-            If Util.是否為封裝檔(cFiles(j).FullName) = 封裝檔類型.贈與檔集 Then
+            If Util.是否為封裝檔(cFiles(j).FullName) = 封裝檔類型.電子媒體封裝檔格式 Then
                 Try
                     Dim doc As New XmlDocument()
                     doc.XmlResolver = Nothing
@@ -194,7 +194,7 @@ Partial Public Class frmDetailScreen
             labelMessage2.Text = ""
             panelMessage.Update()
 
-            If Util.是否為封裝檔(cFiles1(i).FullName) <> 封裝檔類型.非封裝檔 Then
+            If Util.是否為封裝檔(cFiles1(i).FullName) <> 封裝檔類型.不是封裝檔 Then
                 Dim xf As New XMLFile(cFiles1(i).FullName, rbtOCSP_True.Checked, rbtCheckSignature_True.Checked, "")
 
                 writeLog("", xf)
@@ -483,8 +483,8 @@ Partial Public Class frmDetailScreen
         End Try
     End Sub
     Private Sub checkOCSPByFile(ByVal certFile As String)
-        Dim cert As New Cert(Cert.CertificateType.憑證檔, certFile)
-        Dim myOCSP查詢結果 As OCSP查詢結果 = cert.checkOCSP()
+        Dim cert As New Cert(Cert.CertificateType.File, certFile)
+        Dim myOCSP查詢結果 As CertUtil.OCSP查詢結果 = cert.checkOCSP()
     End Sub
 
     Private Sub switchDTDEx(ByVal idx As Integer)

@@ -193,7 +193,7 @@ Partial Public Class frmDetailScreen
             Return
         End If
 
-        Dim config As Configuration
+        Dim config As System.Configuration.Configuration
         Try
 
             ' This is assigned before the config file is written, so the new DTD path is in effect
@@ -290,27 +290,27 @@ Partial Public Class frmDetailScreen
         lstXn = xmlDoc.GetElementsByTagName("作業系統")
         If lstXn.Count > 0 Then
             For Each xn As XmlNode In lstXn
-                If Not xn.Attributes.Item("Name") Is Nothing Then
-                    ddlAppOs.Items.Add(xn.Attributes.Item("Name").InnerText)
-                    ddlDbOs.Items.Add(xn.Attributes.Item("Name").InnerText)
+                If Not xn.Attributes("Name") Is Nothing Then
+                    ddlAppOs.Items.Add(xn.Attributes("Name").InnerText)
+                    ddlDbOs.Items.Add(xn.Attributes("Name").InnerText)
                 End If
             Next
         End If
 
-        lstXn = xmlDoc.GetElementsByTagName("WebServer版本")
+        lstXn = xmlDoc.GetElementsByTagName("IIS版本")
         If lstXn.Count > 0 Then
             For Each xn As XmlNode In lstXn
-                If Not xn.Attributes.Item("Name") Is Nothing Then
-                    ddlAppIis.Items.Add(xn.Attributes.Item("Name").InnerText)
+                If Not xn.Attributes("Name") Is Nothing Then
+                    ddlAppIis.Items.Add(xn.Attributes("Name").InnerText)
                 End If
             Next
         End If
 
-        lstXn = xmlDoc.GetElementsByTagName("程式語言版本")
+        lstXn = xmlDoc.GetElementsByTagName("NET版本")
         If lstXn.Count > 0 Then
             For Each xn As XmlNode In lstXn
-                If Not xn.Attributes.Item("Name") Is Nothing Then
-                    ddlAppNet.Items.Add(xn.Attributes.Item("Name").InnerText)
+                If Not xn.Attributes("Name") Is Nothing Then
+                    ddlAppNet.Items.Add(xn.Attributes("Name").InnerText)
                 End If
             Next
         End If
@@ -318,8 +318,8 @@ Partial Public Class frmDetailScreen
         lstXn = xmlDoc.GetElementsByTagName("資料庫")
         If lstXn.Count > 0 Then
             For Each xn As XmlNode In lstXn
-                If Not xn.Attributes.Item("Name") Is Nothing Then
-                    ddlDbDataBase.Items.Add(xn.Attributes.Item("Name").InnerText)
+                If Not xn.Attributes("Name") Is Nothing Then
+                    ddlDbDataBase.Items.Add(xn.Attributes("Name").InnerText)
                 End If
             Next
         End If
@@ -458,7 +458,7 @@ Partial Public Class frmDetailScreen
     Private Sub btnCreatePlanNo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCreatePlanNo.Click
         Dim u_IsCreate As Boolean
 
-        If RunningState = VerifyState.NULL Then
+        If RunningState = VerifyState.None Then
             u_IsCreate = True
         Else
             If MsgBox("是否重新進行技術鑑定作業？", MsgBoxStyle.Question + MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
@@ -633,7 +633,7 @@ Partial Public Class frmDetailScreen
 
                         ' The state is set only after a successful report. From then on the plan
                         ' button asks before running again.
-                        RunningState = VerifyState.REPORT
+                        RunningState = VerifyState.Finished
                     End If
 
                     Me.Cursor = Windows.Forms.Cursors.Default

@@ -1,0 +1,71 @@
+Imports System.IO
+Imports System.Xml
+Imports Com.Fennono.DigitalFilesToolKits.Entity
+
+''' <summary>
+''' A transfer package (TRANSFER_ENVE.XML) with the media packages it lists. The package itself is
+''' checked as an XMLFile. Each non-local Reference of its signature names one media package,
+''' relative to the transfer package's folder (..\Volume\MEDIA_ENVE.XML); MediaEnvelopeCount is the
+''' number listed and MediaEnvelope holds those found on disk, each checked in turn. The progress
+''' bar steps once per media package.
+''' </summary>
+Public Class TransferEnvelope
+    Private _xMLFile驗證結果 As EnumModule.XMLFile驗證結果
+    Private _MediaEnvelope As New List(Of MediaEnvelope)
+    Private _MediaEnvelopeCount As Integer
+
+    Public Sub New(ByVal xmlFullName As String, ByVal dirName As String, ByVal pb As ProgressBar)
+        _xMLFile驗證結果 = New XMLFile(xmlFullName, False, True, "").xMLFile驗證結果
+
+        Dim doc As New XmlDocument
+        doc.XmlResolver = Nothing
+        doc.Load(xmlFullName)
+        For Each uri As String In EnvelopeReferences(doc)
+            _MediaEnvelopeCount += 1
+            Dim mediaPath As String = ReferencePath(dirName, uri)
+            If File.Exists(mediaPath) Then
+                _MediaEnvelope.Add(New MediaEnvelope(mediaPath, pb))
+                pb.PerformStep()
+                Application.DoEvents()
+            End If
+        Next
+    End Sub
+
+    Public ReadOnly Property xMLFile驗證結果 As EnumModule.XMLFile驗證結果
+        Get
+            Return _xMLFile驗證結果
+        End Get
+    End Property
+
+    Public ReadOnly Property MediaEnvelope As List(Of MediaEnvelope)
+        Get
+            Return _MediaEnvelope
+        End Get
+    End Property
+
+    Public ReadOnly Property MediaEnvelopeCount As Integer
+        Get
+            Return _MediaEnvelopeCount
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The URI of every signature Reference that names a file: local references (#SignTime,
+    ''' #MediaObjId) are left out.
+    ''' </summary>
+    Friend Shared Function EnvelopeReferences(ByVal doc As XmlDocument) As List(Of String)
+        Dim uris As New List(Of String)
+        For Each xn As XmlNode In doc.SelectNodes("//SignedInfo/Reference[@URI]")
+            Dim uri As String = xn.Attributes("URI").Value
+            If Not uri.StartsWith("#") Then uris.Add(uri)
+        Next
+        Return uris
+    End Function
+
+    ''' <summary>
+    ''' A Reference URI (written with \) taken relative to the folder of the package that lists it.
+    ''' </summary>
+    Friend Shared Function ReferencePath(ByVal dirName As String, ByVal uri As String) As String
+        Return Path.GetFullPath(Path.Combine(dirName, uri.Replace("\"c, Path.DirectorySeparatorChar)))
+    End Function
+End Class
