@@ -1,0 +1,37 @@
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' 測試共用：找主視窗的控制項、按下控制項、暫存資料夾、以命令列執行程式
+''' </summary>
+Friend Module Support
+    Friend Function Find(Of T As Control)(form As Form, name As String) As T
+        Return DirectCast(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    Friend Sub Click(c As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, New Object() {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    Friend Function NewTempDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "dftk_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>以使用者的方式從命令列啟動程式，等它結束，傳回結束碼</summary>
+    Friend Function RunProgram(ParamArray args As String()) As Integer
+        Dim psi As New ProcessStartInfo("mono")
+        psi.Arguments = """" & Path.Combine(Application.StartupPath, "Com.Fennono.DigitalFilesToolKits.exe") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))
+        psi.UseShellExecute = False
+        psi.WorkingDirectory = Application.StartupPath
+        Using p As Process = Process.Start(psi)
+            If Not p.WaitForExit(600000) Then
+                p.Kill()
+                Throw New TimeoutException(psi.Arguments)
+            End If
+            Return p.ExitCode
+        End Using
+    End Function
+End Module
