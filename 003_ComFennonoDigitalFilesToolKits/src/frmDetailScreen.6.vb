@@ -101,7 +101,7 @@ Partial Public Class frmDetailScreen
 
             '2014.8.22 支援MetaData.xml 的檔名查核
             Dim XML As New DirectoryInfo(txtCheckXMLPath.Text)
-            Dim fi() As FileInfo = XML.GetFiles("MetaData.xml", SearchOption.AllDirectories)
+            Dim fi() As FileInfo = XML.GetFiles("*", SearchOption.AllDirectories).Where(Function(f) f.Name.Equals("MetaData.xml", StringComparison.OrdinalIgnoreCase)).ToArray()
             If fi.Count <> 0 Then
                 Dim xf As New XMLFile(fi(0).FullName, False, False, "")
 
@@ -131,7 +131,7 @@ Partial Public Class frmDetailScreen
         Dim retBool As Boolean
         Dim HasfoundFile As Boolean = False
         Dim directory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path)
-        Dim cFiles As System.IO.FileInfo() = directory.GetFiles("*.xml")
+        Dim cFiles As System.IO.FileInfo() = directory.GetFiles().Where(Function(f) f.Extension.Equals(".xml", StringComparison.OrdinalIgnoreCase)).ToArray()
         For j As Integer = 0 To cFiles.Length - 1
             If Util.是否為封裝檔(cFiles(j).FullName) = 封裝檔類型.電子媒體封裝檔格式 Then
                 Try
@@ -175,8 +175,8 @@ Partial Public Class frmDetailScreen
         Dim dirTreeNode As New DirTreeNode(path, 2, 2)
         tc.Add(dirTreeNode)
         Dim directory As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(path)
-        Dim cFiles As System.IO.FileInfo() = directory.GetFiles("*.xml")
-        Dim signFiles As System.IO.FileInfo() = directory.GetFiles("*.si")
+        Dim cFiles As System.IO.FileInfo() = directory.GetFiles().Where(Function(f) f.Extension.Equals(".xml", StringComparison.OrdinalIgnoreCase)).ToArray()
+        Dim signFiles As System.IO.FileInfo() = directory.GetFiles().Where(Function(f) f.Extension.Equals(".si", StringComparison.OrdinalIgnoreCase)).ToArray()
         Dim cFiles1 As System.IO.FileInfo() = New FileInfo(cFiles.Length + signFiles.Length - 1) {}
         Array.ConstrainedCopy(cFiles, 0, cFiles1, 0, cFiles.Length)
         Array.ConstrainedCopy(signFiles, 0, cFiles1, cFiles.Length, signFiles.Length)
