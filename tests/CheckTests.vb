@@ -377,8 +377,13 @@ Public Class CheckTests
                                          stopper.Stop()
                                          Click(Find(Of Button)(form, "buttonBreak"))
                                      End Sub
+            Click(Find(Of Label)(form, "lblSubMenu1_1"))
+            Find(Of RadioButton)(form, "rbtOpenDirectory").Checked = True
+            Find(Of TextBox)(form, "txtCheckXMLPath").Text = dir
+            ' 第一次 DoEvents 在檢測第一個封裝檔之前，使用者此時按下「中斷」
             stopper.Start()
-            CheckPath(form, dir, True)
+            Threading.Thread.Sleep(50)
+            Click(Find(Of Button)(form, "btnCheckXML"))
 
             Assert.Single(FileNodes(Find(Of TreeView)(form, "treeViewFiles").Nodes))
         End Using
