@@ -593,9 +593,9 @@ Partial Public Class XMLFile
         Try
             ' Both paths go through GetFullPath so ".." segments collapse before the prefix test.
             ' "C:\a\..\b\x.tif" becomes "C:\b\x.tif" and fails against "C:\a\". The trailing
-            ' backslash keeps "C:\a" from matching "C:\ab\x". Any exception counts as outside.
+            ' separator keeps "C:\a" from matching "C:\ab\x". Any exception counts as outside.
             Dim baseFull As String = IO.Path.GetFullPath(baseFolder + "\")
-            If Not baseFull.EndsWith("\") Then baseFull += "\"
+            If Not baseFull.EndsWith(IO.Path.DirectorySeparatorChar) Then baseFull += IO.Path.DirectorySeparatorChar
             Return IO.Path.GetFullPath(path).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
         Catch
             Return False
