@@ -419,7 +419,7 @@ Public Class ImageDataNode
             If fi.Extension.ToString.ToLower.Equals(".tif") Then
 
                 If System.IO.File.Exists(path) Then
-                    Dim myImage = Image.FromFile(path)
+                    Dim myImage = Image.FromFile(path.Replace("\"c, IO.Path.DirectorySeparatorChar))
                     Dim myGuid = myImage.FrameDimensionsList(0)
                     'Next, the FrameDimension class is created using the Guid object.
                     Dim myFrameDimension = New FrameDimension(myGuid)

@@ -590,7 +590,7 @@ Partial Public Class XMLFile
         Dim baseDir As String = System.IO.Path.GetFullPath(filePath & "\")
         ' The trailing backslash stops a sibling prefix from passing. Without it, "C:\docs" would
         ' accept "C:\docs2\a.txt".
-        If Not baseDir.EndsWith("\") Then baseDir &= "\"
+        If Not baseDir.EndsWith(System.IO.Path.DirectorySeparatorChar) Then baseDir &= System.IO.Path.DirectorySeparatorChar
         Dim fullPath As String = System.IO.Path.GetFullPath(combined)
         ' For example, filePath "C:\docs" and name "..\x.txt" resolve to "C:\x.txt", which fails
         ' the check. The comparison ignores case, as Windows paths do.

@@ -70,6 +70,8 @@ Partial Public Class XMLFile
             image.Save(fs, System.Drawing.Imaging.ImageFormat.Bmp)
 
             resultImage = Image.FromStream(fs)
+            ' Mono's BMP round trip loses the resolution, which makeImage copies; the page keeps the source's.
+            DirectCast(resultImage, Bitmap).SetResolution(image.HorizontalResolution, image.VerticalResolution)
 
             Return resultImage
         Catch ex As Exception
@@ -224,7 +226,7 @@ Partial Public Class XMLFile
                         Return Nothing
                     Else
                         If imgTreeNode.isOneFileOnePage = False Then
-                            Dim srcImg As Image = Image.FromFile(absImageFilePath)
+                            Dim srcImg As Image = Image.FromFile(absImageFilePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                             pageImage = TryCast(GetSpecificPage(srcImg, pageNumber - 1), System.Drawing.Bitmap)
                         Else
                             Dim strm As IO.Stream = _sp.getStream(absImageFilePath)
@@ -595,7 +597,7 @@ Partial Public Class XMLFile
             ' "C:\a\..\b\x.tif" becomes "C:\b\x.tif" and fails against "C:\a\". The trailing
             ' backslash keeps "C:\a" from matching "C:\ab\x". Any exception counts as outside.
             Dim baseFull As String = IO.Path.GetFullPath(baseFolder + "\")
-            If Not baseFull.EndsWith("\") Then baseFull += "\"
+            If Not baseFull.EndsWith(IO.Path.DirectorySeparatorChar) Then baseFull += IO.Path.DirectorySeparatorChar
             Return IO.Path.GetFullPath(path).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
         Catch
             Return False

@@ -40,7 +40,7 @@ Public Class PostObjecViewer
                     bmpx.Dispose()
                     g.Dispose()
                 Else
-                    BMP = TryCast(System.Drawing.Bitmap.FromFile(os.imageFile), Bitmap)
+                    BMP = TryCast(System.Drawing.Bitmap.FromFile(os.imageFile.Replace("\"c, System.IO.Path.DirectorySeparatorChar)), Bitmap)
                     ' White pixels become transparent so the viewer's LightGray background shows
                     ' through.
                     BMP.MakeTransparent(Color.White)

@@ -41,14 +41,13 @@ Partial Public Class frmDetailScreen
     End Function
 
     Private Sub buttonNextPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonNextPage.Click
+        If _currPage >= _currPageCount Then Return
         Try
             Dim start_time As DateTime = DateTime.Now
             If Not _currPageNode Is Nothing Then
-                Dim new_img As Drawing.Image = Drawing.Image.FromFile(_currPageNode.imagePath)
+                Dim new_img As Drawing.Image = Drawing.Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 ' _currPage is 1-based, while frames are 0-based, hence "_currPage - 1". The other
-                ' branch passes the already incremented 1-based value to makeImage. A page outside
-                ' the file makes the frame selection throw, and the catch leaves _currImage as
-                ' Nothing.
+                ' branch passes the already incremented 1-based value to makeImage.
                 _currPage += 1
                 _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Drawing.Bitmap)
             Else
@@ -80,11 +79,10 @@ Partial Public Class frmDetailScreen
 
 
     Private Sub buttonPrevPage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonPrevPage.Click
+        If _currPage <= 1 Then Return
         Try
             If Not _currPageNode Is Nothing Then
-                Dim new_img As Image = Image.FromFile(_currPageNode.imagePath)
-                ' There is no lower bound here. Reaching frame -1 throws, and _currImage becomes
-                ' Nothing.
+                Dim new_img As Image = Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 _currPage -= 1
                 _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Bitmap)
             Else
