@@ -601,7 +601,7 @@ Public Class ScanImageDataNode
     End Sub
 
     Public Function pageNumber(filePath As String) As Integer
-        Dim img1 As Image = Image.FromFile(filePath)
+        Dim img1 As Image = Image.FromFile(filePath.Replace("\"c, Path.DirectorySeparatorChar))
         Return getPageNumber(img1)
     End Function
     Public Function pageNumber(image As Image) As Integer
