@@ -449,7 +449,7 @@ Partial Public Class frmDetailScreen
                 Exit For
             End If
         Next
-        Dim files As FileInfo() = pathinfo.GetFiles("*.xml")
+        Dim files As FileInfo() = pathinfo.GetFiles().Where(Function(f) f.Extension.ToLower = ".xml").ToArray()
         '改為嚴謹比對XML檔名
         For i As Integer = 0 To files.Length - 1
             Application.DoEvents()

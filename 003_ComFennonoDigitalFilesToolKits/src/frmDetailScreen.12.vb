@@ -82,9 +82,9 @@ Partial Public Class frmDetailScreen
                             End If
                             If checkFileName <> "" Then
                                 ' Referenced files are resolved against the folder of the package
-                                ' XML. argFilePath must contain a backslash, or Substring(0, -1)
+                                ' XML. argFilePath must contain a directory separator, or Substring(0, -1)
                                 ' throws.
-                                Dim theLastIndex_ As Integer = argFilePath.LastIndexOf("\")
+                                Dim theLastIndex_ As Integer = argFilePath.LastIndexOf(Path.DirectorySeparatorChar)
                                 Dim theSignPath As String = argFilePath.Substring(0, theLastIndex_)
 
                                 If Not theSignPath.EndsWith("\") Then theSignPath = theSignPath & "\"
@@ -115,7 +115,7 @@ Partial Public Class frmDetailScreen
 
             Next
         Else
-            Dim theLastIndex_ As Integer = argFilePath.LastIndexOf("\")
+            Dim theLastIndex_ As Integer = argFilePath.LastIndexOf(Path.DirectorySeparatorChar)
             Dim theSignPath As String = argFilePath.Substring(0, theLastIndex_)
 
 
@@ -202,7 +202,7 @@ Partial Public Class frmDetailScreen
         For i = 0 To nodes_Referce.Count - 1
             Dim theUri As String = nodes_Referce(i).Attributes("URI").Value.ToString
             If Not theUri.StartsWith("#") Then
-                Dim theLastIndex_ As Integer = argFilePath.LastIndexOf("\")
+                Dim theLastIndex_ As Integer = argFilePath.LastIndexOf(Path.DirectorySeparatorChar)
                 Dim theSignPath As String = argFilePath.Substring(0, theLastIndex_)
 
                 If Not theSignPath.EndsWith("\") Then theSignPath = theSignPath & "\"
@@ -233,7 +233,7 @@ Partial Public Class frmDetailScreen
             ' When the package file name ends with C.XML, in any case, every file in its folder is
             ' listed as well. Each of these entries gets the package path as FilePath, not its own
             ' path.
-            Dim folder As New DirectoryInfo(argFilePath.Substring(0, argFilePath.LastIndexOf("\")))
+            Dim folder As New DirectoryInfo(argFilePath.Substring(0, argFilePath.LastIndexOf(Path.DirectorySeparatorChar)))
             Dim filesArry2 As FileInfo() = folder.GetFiles()
             For Each fileX As FileInfo In filesArry2
                 Dim ThisDetail As FileDetail = GetFileVersion(fileX.FullName)
@@ -476,6 +476,7 @@ Partial Public Class frmDetailScreen
                 dr("EnveFileType") = EnvelopeDT.DefaultView.Item(0)("EnveFileType")
                 dr("EnveVer") = EnvelopeDT.DefaultView.Item(0)("EnveVer").ToString
                 dr("ErrorInfo") = ""
+                dr("EnveFormatType") = EnvelopeDT.DefaultView.Item(0)("EnveFormatType")
                 SamplingDT.Rows.Add(dr)
             End If
 

@@ -432,7 +432,7 @@ Partial Public Class frmDetailScreen
     Next
 
     '檢查資料
-    FICollection = aDirectory.GetFiles("*.xml")
+    FICollection = aDirectory.GetFiles().Where(Function(f) f.Extension.ToLower = ".xml").ToArray()
     For index As Integer = 0 To FICollection.Length - 1
       ' Lets the form repaint and handle input between files, so the labels update and the break
       ' flag can change during a long scan.

@@ -597,6 +597,7 @@ Partial Public Class frmDetailScreen
             If VerifyDocValidation(EnvelopeDT, u_vEnveLib) Then
 
                 simple()
+                lblSubMenu2_3.Enabled = True
 
                 labelMessage1.Text = "產生鑑定報告中"
 
