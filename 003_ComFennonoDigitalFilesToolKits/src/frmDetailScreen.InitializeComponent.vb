@@ -996,7 +996,7 @@ Partial Class frmDetailScreen
         Place(Me.dg1, "dg1", Me.tabPage2, Nothing, 5, 76, 1050, 452)
         Me.dg1.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         Me.dg1.CaptionVisible = False
-
+        ' Sampling conditions read by the appraisal run and by manual sampling (shown with 2-3)
         ' Sampling conditions read by the appraisal run
         Place(Me.GroupBox8, "GroupBox8", Me.pnlSubMenu2_3Content, "抽樣條件", 10, 50, 700, 205)
         PlaceLabel(Me.Label88, "Label88", Me.GroupBox8, "年度範圍", 10, 25, 90)
@@ -1033,7 +1033,7 @@ Partial Class frmDetailScreen
         Me.dgSample.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         Me.dgSample.CaptionVisible = False
         Me.dgSample.ReadOnly = True
-        ' A second set of sampling conditions that no code reads (the run reads the 抽樣設定 tab):
+        ' A second set of sampling conditions that no code reads (both read the conditions above):
         ' created, kept hidden.
         PlaceLabel(Me.Label77, "Label77", Me.pnlSubMenu2_3Content, "年度範圍", 300, 12, 70)
         Place(Me.txYearS, "txYearS", Me.pnlSubMenu2_3Content, Nothing, 370, 12, 60, 23)
