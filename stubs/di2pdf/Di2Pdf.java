@@ -1,7 +1,10 @@
-// Stand-in for the DI-to-PDF converter, written for this project: reads the DI document's element
-// text (its DTD is not fetched), lays it out as XSL-FO and has Apache FOP (Debian package `fop`)
-// write the PDF, with FOP's font auto-detection finding the installed fonts.
-// Run: java Di2Pdf.java <diFile> <pdfFile>
+// Stand-in for the DI-to-PDF converter, written for this project: reads the DI document with the
+// DTD it is handed (the one its DOCTYPE names, from the program's DTD folder), lays its element
+// text out as XSL-FO and has Apache FOP (Debian package `fop`) write the PDF, with FOP's font
+// auto-detection finding the installed fonts. Dates (elements named ...日期) are written as the
+// chosen example: 1 = 110/08/24 14:00:00, 2 = 11008241400, 3 = 110年08月24日 下午2時00分; 0 keeps
+// them as written.
+// Run: java Di2Pdf.java <diFile> <pdfFile> [<dtdFile> [<dateFormat>]]
 import java.io.File;
 import java.io.StringReader;
 import java.nio.charset.StandardCharsets;
@@ -9,6 +12,8 @@ import java.nio.file.Files;
 import java.nio.file.Path;
 import java.util.ArrayList;
 import java.util.List;
+import java.util.regex.Matcher;
+import java.util.regex.Pattern;
 import java.util.stream.Stream;
 
 import javax.xml.parsers.DocumentBuilder;
@@ -37,14 +42,16 @@ public class Di2Pdf {
             + "</fop>\n";
 
     public static void main(String[] args) throws Exception {
-        if (args.length != 2) {
-            System.err.println("usage: java Di2Pdf.java <diFile> <pdfFile>");
+        if (args.length < 2 || args.length > 4) {
+            System.err.println("usage: java Di2Pdf.java <diFile> <pdfFile> [<dtdFile> [<dateFormat>]]");
             System.exit(2);
         }
         File di = new File(localPath(args[0]));
         File pdf = new File(localPath(args[1]));
+        File dtd = args.length > 2 ? new File(localPath(args[2])) : null;
+        dateFormat = args.length > 3 ? Integer.parseInt(args[3]) : 0;
 
-        String fo = toFo(parse(di));
+        String fo = toFo(parse(di, dtd));
 
         Path work = Files.createTempDirectory("di2pdf");
         try {
@@ -75,14 +82,24 @@ public class Di2Pdf {
         return File.separatorChar == '/' ? p.replace('\\', '/') : p;
     }
 
-    /** Loads the DI without fetching its DTD or any external entity. */
-    private static Document parse(File di) throws Exception {
+    private static int dateFormat;
+
+    /**
+     * Loads the DI with the given DTD file standing for the one its DOCTYPE names (entities and
+     * default attributes come from it); nothing else is fetched. Without a DTD file none is read.
+     */
+    private static Document parse(File di, File dtd) throws Exception {
         DocumentBuilderFactory f = DocumentBuilderFactory.newInstance();
         f.setValidating(false);
         f.setNamespaceAware(false);
-        f.setFeature("http://apache.org/xml/features/nonvalidating/load-external-dtd", false);
+        f.setFeature("http://apache.org/xml/features/nonvalidating/load-external-dtd", dtd != null);
         DocumentBuilder b = f.newDocumentBuilder();
-        b.setEntityResolver((publicId, systemId) -> new InputSource(new StringReader("")));
+        b.setEntityResolver((publicId, systemId) -> {
+            if (dtd != null && systemId != null && systemId.endsWith(dtd.getName())) {
+                return new InputSource(dtd.toURI().toString());
+            }
+            return new InputSource(new StringReader(""));
+        });
         return b.parse(di);
     }
 
@@ -135,8 +152,12 @@ public class Di2Pdf {
             collectText(e, parts);
         }
 
+        String text = String.join(" ", parts);
+        if (e.getTagName().endsWith("日期")) {
+            text = formatDate(text);
+        }
         fo.append("<fo:block start-indent=\"").append(2 * level).append("em\" space-after=\"4pt\">")
-                .append(escape(label + String.join(" ", parts))).append("</fo:block>\n");
+                .append(escape(label + text)).append("</fo:block>\n");
         for (Element item : items) {
             render(item, level + 1, fo);
         }
@@ -164,6 +185,60 @@ public class Di2Pdf {
         }
         for (Node c = n.getFirstChild(); c != null; c = c.getNextSibling()) {
             collectText(c, parts);
+        }
+    }
+
+    /**
+     * A date read as year, month, day and an optional hour, minute (and second), either in groups
+     * of digits (110/08/24 14:00, 中華民國110年8月24日 下午2時) or run together (11008241400,
+     * 20210824); years after 1911 are taken as western and turned to the ROC year. Written in the
+     * chosen example; text that reads as no date, or format 0, is kept.
+     */
+    private static String formatDate(String text) {
+        if (dateFormat < 1 || dateFormat > 3) {
+            return text;
+        }
+        List<String> g = new ArrayList<>();
+        Matcher m = Pattern.compile("\\d+").matcher(text);
+        while (m.find()) {
+            g.add(m.group());
+        }
+        if (g.size() == 1) {
+            String d = g.get(0);
+            int y = d.length() % 2 == 1 ? 3 : 4;
+            g.clear();
+            if (d.length() >= y + 4 && d.length() <= y + 10) {
+                g.add(d.substring(0, y));
+                for (int i = y; i + 2 <= d.length(); i += 2) {
+                    g.add(d.substring(i, i + 2));
+                }
+            }
+        }
+        List<Integer> n = new ArrayList<>();
+        for (String x : g) {
+            if (x.length() > 4) {
+                return text;
+            }
+            n.add(Integer.parseInt(x));
+        }
+        if (n.size() < 3) {
+            return text;
+        }
+        int y = n.get(0) > 1911 ? n.get(0) - 1911 : n.get(0);
+        int mo = n.get(1), d = n.get(2);
+        boolean time = n.size() >= 5;
+        int h = time ? n.get(3) : 0, mi = time ? n.get(4) : 0, s = n.size() >= 6 ? n.get(5) : 0;
+        if (time && text.contains("下午") && h < 12) {
+            h += 12;
+        }
+        switch (dateFormat) {
+            case 1:
+                return String.format("%d/%02d/%02d", y, mo, d) + (time ? String.format(" %02d:%02d:%02d", h, mi, s) : "");
+            case 2:
+                return String.format("%03d%02d%02d", y, mo, d) + (time ? String.format("%02d%02d", h, mi) : "");
+            default:
+                return String.format("%d年%02d月%02d日", y, mo, d)
+                        + (time ? String.format(" %s%d時%02d分", h < 12 ? "上午" : "下午", h > 12 ? h - 12 : h, mi) : "");
         }
     }
 
