@@ -1,6 +1,9 @@
 Imports System.IO
 Imports System.Reflection
 
+' Windows Forms under Mono takes one window-making test at a time
+<Assembly: Xunit.v3.Parallelization(Mode:=Xunit.Sdk.ParallelMode.None)>
+
 ''' <summary>
 ''' 測試共用：找主視窗的控制項、按下控制項、暫存資料夾、以命令列執行程式
 ''' </summary>
