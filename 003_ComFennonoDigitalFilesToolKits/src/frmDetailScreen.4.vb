@@ -347,7 +347,7 @@ Partial Public Class frmDetailScreen
             MetaDataProcess.Log = log
             If MappingRule = EnumModule.DigitFileFolderMappingRule.FollowUserDefined Then MetaDataProcess.MappingResult = Me.UserDefined_MappingResult
 
-            If File.Exists(Application.StartupPath & "\" & My.Settings.DTDSchemaFile) Then
+            If File.Exists(Application.StartupPath & "\" & My.Settings.DTDSchemaFile_99) Then
                 ' All the work runs on the UI thread. DoEvents and panelMessage.Update let the new
                 ' status text paint before the next long step blocks the UI.
                 Application.DoEvents()
@@ -365,7 +365,7 @@ Partial Public Class frmDetailScreen
                 End If
             Else
                 Me.Cursor = Cursors.Default
-                ShowInfoMsg(My.Settings.DTDSchemaFile & "檔案不存在，無法進行封裝！")
+                ShowInfoMsg(My.Settings.DTDSchemaFile_99 & "檔案不存在，無法進行封裝！")
                 Return
             End If
 

@@ -426,7 +426,7 @@ Partial Public Class frmDetailScreen
     End Sub
 
     Private Sub CopyDTDFile(ByVal argDS As DataSet)
-        Dim DataTable As DataTable = argDS.Tables("電子檔案詮釋資料檢核完成")
+        Dim DataTable As DataTable = argDS.Tables("附件四檢核完成")
 
         Dim strDigitFileFolderPath As String = ""
 
