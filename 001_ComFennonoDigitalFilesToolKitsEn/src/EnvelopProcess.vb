@@ -325,7 +325,7 @@ Public Class EnvelopProcess
 
                     For i As Integer = 0 To tifFiles.Length - 1
                         Dim fi As New FileInfo(tifFiles(i))
-                        File.Copy(fi.FullName, strDestFolderPath.TrimEnd("\") & "\" & fi.Name, True)
+                        File.Copy(fi.FullName, strDestFolderPath.TrimEnd("\") & "\" & fi.Name.ToUpper(), True)
                     Next
                     Log.AddLog("複製「待封裝電子檔案」到文號「" & strDocNo & "」對應的「電子檔案封裝檔資料夾(路徑：" & strDestFolderPath & ")」完成")
 
@@ -379,7 +379,7 @@ Public Class EnvelopProcess
                             Dim rl As Integer
                             Dim fs As New FileStream(fi.FullName, FileMode.Open)
 
-                            Dim ws As New FileStream(strDestFolderPath.TrimEnd("\") & "\" & fi.Name, FileMode.Create)
+                            Dim ws As New FileStream(strDestFolderPath.TrimEnd("\") & "\" & fi.Name.ToUpper(), FileMode.Create)
                             Dim cs As New CryptoStream(fs, tDESkey.CreateEncryptor(), CryptoStreamMode.Read)
 
                             Try

@@ -374,7 +374,7 @@ Partial Public Class frmDetailScreen
 
             Try
 
-                Dim myTable As New Collections.Specialized.HybridDictionary
+                Dim myTable As New Collections.Specialized.OrderedDictionary
                 Dim strTmp As String = My.Application.CommandLineArgs(1)
 
                 If File.Exists(strTmp) Then
@@ -402,8 +402,8 @@ Partial Public Class frmDetailScreen
 
                 ' These keys depend on each other: the image-list path key reads rbtUserDefined,
                 ' and the metadata path keys read rbtAtt7_Separate. Those radios are set by other
-                ' keys in this same loop. HybridDictionary does not promise to enumerate in file
-                ' order, so a dependent key can be seen before the key that sets its radio.
+                ' keys in this same loop. The keys are applied in file order, so the key that sets
+                ' a radio must come before the path key that reads it.
                 For Each de As DictionaryEntry In myTable
                     Select Case de.Key
                         Case "檔案移出機關代碼"
