@@ -161,7 +161,7 @@ Public Class MetaDataProcess
                 Return False
             End Try
             Select Case DTDType
-                Case EnumModule.MetaDataDTDFormat.Att4, EnumModule.MetaDataDTDFormat.Att7_Separate
+                Case EnumModule.MetaDataDTDFormat.Att4, EnumModule.MetaDataDTDFormat.Att7_in_1
                     '案件資料
                     For Each eleCase As XElement In DocDoc.Descendants.Where(Function(e1) e1.Name = "案卷")
                         Try
