@@ -49,20 +49,20 @@ Public Class PackagingTests
         Next
     End Sub
 
-    ''' <summary>案卷與案件分離的 XML 詮釋資料；without 為缺「案由」的案件</summary>
-    Private Shared Sub WriteXmlMetadata(dir As String, Optional without As Integer = -1)
+    ''' <summary>XML 詮釋資料：案卷與案件分離(case.xml、doc.xml)或整合(case.xml)；without 為缺「案由」的案件</summary>
+    Private Shared Sub WriteXmlMetadata(dir As String, Optional without As Integer = -1, Optional oneFile As Boolean = False)
         Dim cases As New StringBuilder("<ROWSET>")
         For c As Integer = 1 To 2
             cases.Append("<案卷><年度號>104</年度號><分類號>0101</分類號><案次號>" & c & "</案次號><案名>測試案" & c & "</案名><保存年限>10</保存年限><密等 代碼=""1""/></案卷>")
         Next
-        File.WriteAllText(Path.Combine(dir, "case.xml"), cases.Append("</ROWSET>").ToString)
-        Dim rows As New StringBuilder("<ROWSET>")
+        Dim rows As StringBuilder = If(oneFile, cases, New StringBuilder("<ROWSET>"))
+        If Not oneFile Then File.WriteAllText(Path.Combine(dir, "case.xml"), cases.Append("</ROWSET>").ToString)
         For i As Integer = 0 To Docs.GetLength(0) - 1
             rows.Append("<案件><年度號>104</年度號><分類號>0101</分類號><案次號>" & Docs(i, 0) & "</案次號><卷次號>1</卷次號><目次號>" & Docs(i, 1) &
                         "</目次號>" & If(i = without, "", "<案由>案由" & i & "</案由>") & "<文件產生日期>104010" & i & "</文件產生日期><收文字號><文字>府授字第" & Docs(i, 2) &
                         "號</文字></收文字號><密等 代碼=""1""/><數量>2</數量></案件>")
         Next
-        File.WriteAllText(Path.Combine(dir, "doc.xml"), rows.Append("</ROWSET>").ToString)
+        File.WriteAllText(Path.Combine(dir, If(oneFile, "case.xml", "doc.xml")), rows.Append("</ROWSET>").ToString)
     End Sub
 
     ''' <summary>命令列模式 3 的設定檔：「鍵>值」，每行一項；選項(more)在讀取它們的路徑之前</summary>
@@ -93,7 +93,7 @@ Public Class PackagingTests
         Assert.Single(Directory.GetFiles(out, "MEDIA_ENVE.XML", SearchOption.AllDirectories))
         Assert.Single(Directory.GetFiles(out, "MetaData.XML", SearchOption.AllDirectories))
         Assert.Single(Directory.GetFiles(out, "TRANSFER_ENVE.XML", SearchOption.AllDirectories))
-        Assert.Single(Directory.GetFiles(dir, "*.log"))
+        Assert.DoesNotContain("發生錯誤", File.ReadAllText(Directory.GetFiles(dir, "*.log").Single()))
 
         ' 檢測(J1)：如使用者以「更新白名單」裝入卡片替身寫出的、含測試CA的 CAWHITELIST.XML
         Dim datas As String = Path.Combine(Application.StartupPath, "Datas")
@@ -134,14 +134,15 @@ Public Class PackagingTests
     <Fact>
     Public Sub UserMappingFilePackagesOnlyTheDocumentsItMaps()
         Dim dir As String = NewTempDir()
-        WriteXmlMetadata(dir)
+        WriteXmlMetadata(dir, oneFile:=True)
         WriteImages(Path.Combine(dir, "img"), Function(i) "scan" & i)
         ' 對照表(收文號,影像檔路徑)：第一行為標題；最後一件未列入
         Dim map As String = Path.Combine(dir, "map.txt")
         File.WriteAllLines(map, New String() {"收文號,影像檔路徑"}.Concat(Enumerable.Range(0, 4).Select(Function(i) Docs(i, 2) & "," & Path.Combine(dir, "img", "scan" & i))))
 
         RunProgram("3", Settings(dir, "600", "檔案詮釋資料與影像檔對應規則(1：收文號或發文號；2：依檔案；3：使用者自建)>3",
-            "使用者自建之對照表檔案(收文號，影像檔路徑)>" & map), dir, "0000")
+            "使用者自建之對照表檔案(收文號，影像檔路徑)>" & map,
+            "詮釋資料格式(1：檔案目錄彙送格式（附件七或附錄2）(案卷與案件分離)；2：檔案目錄彙送格式（附件七或附錄2）(案卷與案件整合)；3：檔案目錄傳輸格式表（附表三）)>2"), dir, "0000")
 
         Assert.Equal({"1040000011O.XML", "1040000012O.XML", "1040000021O.XML", "1040000022O.XML"}, Packages(dir).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n))
     End Sub
