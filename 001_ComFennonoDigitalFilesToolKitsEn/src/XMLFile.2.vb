@@ -685,7 +685,7 @@ Partial Public Class XMLFile
                 ' "..\x.pdf" becomes C:\x.pdf, is reported as 不符規定, and is not hashed.
                 Dim baseDir As String = Path.GetFullPath(Path.GetDirectoryName(New Uri(xmlDocument.BaseURI).LocalPath))
                 Dim fullPath As String = Path.GetFullPath(baseDir & "\" & p.Attributes("URI").Value)
-                If Not fullPath.StartsWith(baseDir.TrimEnd("\"c) & "\", StringComparison.OrdinalIgnoreCase) Then
+                If Not fullPath.StartsWith(baseDir.TrimEnd("\"c, Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase) Then
                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.外部檔案不符規定
                     _不符規定外部檔案集合.Add(p.Attributes("URI").Value)
                     Continue For
