@@ -617,7 +617,7 @@ Partial Public Class frmDetailScreen
         Next
 
         Dim afi() As FileInfo
-        afi = di.GetFiles("*.xml")
+        afi = Array.FindAll(di.GetFiles(), Function(f) f.Extension.Equals(".xml", StringComparison.OrdinalIgnoreCase))
         Return (cnt + afi.Length)
     End Function
 
@@ -635,7 +635,7 @@ Partial Public Class frmDetailScreen
         Next
 
         Dim afi() As FileInfo
-        afi = di.GetFiles("*.xml")
+        afi = Array.FindAll(di.GetFiles(), Function(f) f.Extension.Equals(".xml", StringComparison.OrdinalIgnoreCase))
 
         For i = 0 To afi.Length - 1
             Application.DoEvents()
