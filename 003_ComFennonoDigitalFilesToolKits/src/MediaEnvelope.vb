@@ -7,7 +7,8 @@ Imports Com.Fennono.DigitalFilesToolKits.Entity
 ''' checked as an XMLFile. Its signature references each electronic package (DocNo\DocNoO.XML,
 ''' relative to its folder) and the volume's MetaData.XML; ElectronicFileEnvelopeCount is the
 ''' number of electronic packages listed and ElectronicFileEnvelope holds those found on disk, each
-''' checked as an XMLFile. The progress bar steps once per electronic package.
+''' checked as an XMLFile (TransferEnvelope.CheckedXMLFile). The progress bar steps once per
+''' electronic package.
 ''' </summary>
 Public Class MediaEnvelope
     Private _xMLFile驗證結果 As EnumModule.XMLFile驗證結果
@@ -15,7 +16,7 @@ Public Class MediaEnvelope
     Private _ElectronicFileEnvelopeCount As Integer
 
     Public Sub New(ByVal xmlFullName As String, ByVal pb As ProgressBar)
-        _xMLFile驗證結果 = New XMLFile(xmlFullName, False, True, "").xMLFile驗證結果
+        _xMLFile驗證結果 = TransferEnvelope.CheckedXMLFile(xmlFullName).xMLFile驗證結果
 
         Dim dirName As String = Path.GetDirectoryName(xmlFullName)
         Dim doc As New XmlDocument
@@ -26,7 +27,7 @@ Public Class MediaEnvelope
             _ElectronicFileEnvelopeCount += 1
             Dim envePath As String = TransferEnvelope.ReferencePath(dirName, uri)
             If File.Exists(envePath) Then
-                _ElectronicFileEnvelope.Add(New XMLFile(envePath, False, True, ""))
+                _ElectronicFileEnvelope.Add(TransferEnvelope.CheckedXMLFile(envePath))
                 pb.PerformStep()
                 Application.DoEvents()
             End If

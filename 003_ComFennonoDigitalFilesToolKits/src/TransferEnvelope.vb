@@ -1,3 +1,4 @@
+Imports System.Configuration
 Imports System.IO
 Imports System.Xml
 Imports Com.Fennono.DigitalFilesToolKits.Entity
@@ -7,7 +8,8 @@ Imports Com.Fennono.DigitalFilesToolKits.Entity
 ''' checked as an XMLFile. Each non-local Reference of its signature names one media package,
 ''' relative to the transfer package's folder (..\Volume\MEDIA_ENVE.XML); MediaEnvelopeCount is the
 ''' number listed and MediaEnvelope holds those found on disk, each checked in turn. The progress
-''' bar steps once per media package.
+''' bar steps once per media package. OCSP and signature checking follow the exe config keys
+''' rbtOCSP and rbtCheckSignature, the switches of the settings screen.
 ''' </summary>
 Public Class TransferEnvelope
     Private _xMLFile驗證結果 As EnumModule.XMLFile驗證結果
@@ -15,7 +17,7 @@ Public Class TransferEnvelope
     Private _MediaEnvelopeCount As Integer
 
     Public Sub New(ByVal xmlFullName As String, ByVal dirName As String, ByVal pb As ProgressBar)
-        _xMLFile驗證結果 = New XMLFile(xmlFullName, False, True, "").xMLFile驗證結果
+        _xMLFile驗證結果 = CheckedXMLFile(xmlFullName).xMLFile驗證結果
 
         Dim doc As New XmlDocument
         doc.XmlResolver = Nothing
@@ -60,6 +62,16 @@ Public Class TransferEnvelope
             If Not uri.StartsWith("#") Then uris.Add(uri)
         Next
         Return uris
+    End Function
+
+    ''' <summary>
+    ''' A package checked as the main window checks one, with the switches as the settings screen
+    ''' last saved them in the exe config, read as at start (F.3): OCSP on unless "False", signature
+    ''' checking off unless "True".
+    ''' </summary>
+    Friend Shared Function CheckedXMLFile(ByVal xmlFullName As String) As XMLFile
+        Dim settings As KeyValueConfigurationCollection = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).AppSettings.Settings
+        Return New XMLFile(xmlFullName, settings("rbtOCSP").Value <> "False", settings("rbtCheckSignature").Value = "True", "")
     End Function
 
     ''' <summary>
