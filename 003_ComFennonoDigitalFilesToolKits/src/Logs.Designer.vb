@@ -33,7 +33,7 @@ Partial Class Logs
         '
         Me.dataGridViewLogs.AllowUserToAddRows = False
         Me.dataGridViewLogs.AllowUserToDeleteRows = False
-        Me.dataGridViewLogs.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
+        Me.dataGridViewLogs.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.DisplayedCells
         Me.dataGridViewLogs.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.dataGridViewLogs.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dataGridViewLogs.Location = New System.Drawing.Point(0, 0)

@@ -25,6 +25,13 @@ Public Class Logs
         Next
     End Sub
 
+    ''' <summary>
+    ''' The columns are sized to their cells once the rows are on screen.
+    ''' </summary>
+    Private Sub Logs_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+        dataGridViewLogs.AutoResizeColumns()
+    End Sub
+
     Private Sub buttonClose_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonClose.Click
         Me.Close()
     End Sub
