@@ -33,6 +33,7 @@ Public Class ReportAndLogTests
     Private ReadOnly _ca As New X509Certificate2(Convert.FromBase64String(CaCert))
     Private ReadOnly _whiteList As String = Path.Combine(Application.StartupPath, "Datas", "Custom_CAWhiteList.xml")
     Private ReadOnly _whiteListBytes As Byte()
+    Private ReadOnly _dirs As New List(Of String)
     Private ReadOnly _signatureCheck As String = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).AppSettings.Settings("rbtCheckSignature").Value
 
     Public Sub New()
@@ -46,6 +47,9 @@ Public Class ReportAndLogTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        For Each dir As String In _dirs
+            Directory.Delete(dir, True)
+        Next
         SaveSignatureCheck(_signatureCheck)
         File.WriteAllBytes(_whiteList, _whiteListBytes)
         Using store As New X509Store(StoreName.CertificateAuthority, StoreLocation.CurrentUser)
@@ -57,7 +61,7 @@ Public Class ReportAndLogTests
     <Fact>
     Public Sub SessionReportListsTheCheckedFilesByResultWithStatistics()
         ' Lower-case .xml: the folder check (J1) lists *.xml, which is case-sensitive under Mono.
-        Dim dir As String = NewTempDir()
+        Dim dir As String = TempDir()
         Dim good1 As String = WritePackage(Path.Combine(dir, "a"), "DOC001", "1", "001", ".xml")
         Dim good2 As String = WritePackage(Path.Combine(dir, "b"), "DOC002", "1", "002", ".xml")
         Dim broken As String = WritePackage(Path.Combine(dir, "c"), "DOC003", "1", "003", ".xml")
@@ -91,7 +95,7 @@ Public Class ReportAndLogTests
     ''' <summary>A package whose only finding is a page of a kind not allowed (外部檔案不符規定) is a warning.</summary>
     <Fact>
     Public Sub WarningOnlyPackageCountsAsPassedButIsListedAsFailed()
-        Dim dir As String = NewTempDir()
+        Dim dir As String = TempDir()
         Using form As New frmDetailScreen()
             form.Show()
             Application.DoEvents()
@@ -111,7 +115,7 @@ Public Class ReportAndLogTests
 
     <Fact>
     Public Sub CheckLogListsTheFilesRowOfACheckedPackage()
-        Dim package As String = WritePackage(NewTempDir(), "DOC001", "1", "001")
+        Dim package As String = WritePackage(TempDir(), "DOC001", "1", "001")
         Using form As New frmDetailScreen()
             form.Show()
             Application.DoEvents()
@@ -167,7 +171,7 @@ Public Class ReportAndLogTests
 
     <Fact>
     Public Sub TransferCheckCountsEveryPackageOfATwoVolumeTree()
-        Dim root As String = WriteTransferTree(NewTempDir())
+        Dim root As String = WriteTransferTree(TempDir())
         Using form As New frmDetailScreen()
             form.Show()
             Application.DoEvents()
@@ -182,7 +186,7 @@ Public Class ReportAndLogTests
     ''' <summary>A changed page makes its package invalid; a package listed but missing counts as an error too.</summary>
     <Fact>
     Public Sub TransferCheckCountsChangedAndMissingPackagesAsErrors()
-        Dim root As String = WriteTransferTree(NewTempDir())
+        Dim root As String = WriteTransferTree(TempDir())
         Dim docs As String() = Directory.GetFiles(root, "DOC*O.XML", SearchOption.AllDirectories).OrderBy(Function(p) p).ToArray()
         File.AppendAllText(Path.Combine(Path.GetDirectoryName(docs(0)), "P1.TIF"), "changed")
         File.Delete(docs(2))
@@ -195,6 +199,11 @@ Public Class ReportAndLogTests
             Assert.Equal("受檢數量：2，錯誤數量：2(應檢數量：3)", Find(Of Label)(form, "LblElectronicEnvelopeCount").Text)
         End Using
     End Sub
+
+    Private Function TempDir() As String
+        _dirs.Add(NewTempDir())
+        Return _dirs.Last()
+    End Function
 
     Private Shared Sub CheckTransferTree(form As frmDetailScreen, root As String)
         Click(Find(Of Label)(form, "lblMenu3"))
