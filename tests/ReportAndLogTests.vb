@@ -174,8 +174,7 @@ Public Class ReportAndLogTests
             form.Show()
             Application.DoEvents()
             CheckTransferTree(form, root)
-            ' The transfer package itself is found; its verdict is left to the check (its ..\ references).
-            Assert.StartsWith("受檢數量：1，", Find(Of Label)(form, "LblTransferEnvelopeCount").Text)
+            Assert.StartsWith("受檢數量：1，錯誤數量：0", Find(Of Label)(form, "LblTransferEnvelopeCount").Text)
             Assert.Equal("受檢數量：2，錯誤數量：0(應檢數量：2)", Find(Of Label)(form, "LblMediaEnvelopeCount").Text)
             Assert.Equal("受檢數量：3，錯誤數量：0(應檢數量：3)", Find(Of Label)(form, "LblElectronicEnvelopeCount").Text)
         End Using

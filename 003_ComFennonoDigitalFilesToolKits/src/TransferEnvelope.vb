@@ -5,8 +5,10 @@ Imports Com.Fennono.DigitalFilesToolKits.Entity
 
 ''' <summary>
 ''' A transfer package (TRANSFER_ENVE.XML) with the media packages it lists. The package itself is
-''' checked as an XMLFile. Each non-local Reference of its signature names one media package,
-''' relative to the transfer package's folder (..\Volume\MEDIA_ENVE.XML); MediaEnvelopeCount is the
+''' checked as an XMLFile; it lies in the first volume and names the media package of every volume
+''' as ..\Volume\MEDIA_ENVE.XML, which the XMLFile check reports as 外部檔案不符規定: that flag is left
+''' out here, since each media package is found and checked below. Each non-local Reference of
+''' its signature names one media package, relative to the transfer package's folder; MediaEnvelopeCount is the
 ''' number listed and MediaEnvelope holds those found on disk, each checked in turn. The progress
 ''' bar steps once per media package. OCSP and signature checking follow the exe config keys
 ''' rbtOCSP and rbtCheckSignature, the switches of the settings screen.
@@ -17,7 +19,7 @@ Public Class TransferEnvelope
     Private _MediaEnvelopeCount As Integer
 
     Public Sub New(ByVal xmlFullName As String, ByVal dirName As String, ByVal pb As ProgressBar)
-        _xMLFile驗證結果 = CheckedXMLFile(xmlFullName).xMLFile驗證結果
+        _xMLFile驗證結果 = CheckedXMLFile(xmlFullName).xMLFile驗證結果 And Not EnumModule.XMLFile驗證結果.外部檔案不符規定
 
         Dim doc As New XmlDocument
         doc.XmlResolver = Nothing
