@@ -50,33 +50,11 @@ Public Class AppraisalTests
         File.WriteAllText(Path.Combine(folder, docNo & "O.XML"), xml)
     End Sub
 
-    ''' <summary>
-    ''' Runs action while a timer answers every message box the program shows (Yes / OK, as a
-    ''' user would) and returns the texts of those boxes.
-    ''' </summary>
-    Private Shared Function Answering(action As Action) As List(Of String)
-        Dim seen As New List(Of String)
-        Using t As New Timer With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
-                                           seen.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
-                                           f.DialogResult = DialogResult.Yes
-                                       End If
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-            t.Stop()
-        End Using
-        Return seen
-    End Function
-
     ''' <summary>Input and output folders, 執行技術鑑定 (menu 2 open); returns the plan number.</summary>
     Private Shared Function Appraise(form As frmDetailScreen, inDir As String, outDir As String) As String
         Find(Of TextBox)(form, "txInPath").Text = inDir
         Find(Of TextBox)(form, "txOutPath").Text = outDir
-        Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnCreatePlanNo")))
+        Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnCreatePlanNo")), DialogResult.Yes)
         Assert.All(msgs, Sub(m) Assert.Equal("產生鑑定報告完成!", m))
         Return Find(Of TextBox)(form, "txPlanNo").Text
     End Function
@@ -129,17 +107,17 @@ Public Class AppraisalTests
             Dim menu As Label = Find(Of Label)(form, "lblSubMenu2_3")
             Assert.True(menu.Enabled)
 
-            Answering(Sub() Click(menu))
+            Answering(Sub() Click(menu), DialogResult.Yes)
             Find(Of TextBox)(form, "txNum1").Text = "2"
-            Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnSampling")))
+            Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnSampling")), DialogResult.Yes)
 
             Assert.Contains("抽樣作業完成後，可進行「產生鑑定報告」作業", msgs)
             Dim sample As DataTable = CType(Find(Of DataGrid)(form, "dgSample").DataSource, DataTable)
             Assert.Equal(2, sample.Rows.Count)
-            Answering(Sub() Click(Find(Of Label)(form, "lblSubMenu2_4")))
+            Answering(Sub() Click(Find(Of Label)(form, "lblSubMenu2_4")), DialogResult.Yes)
             Assert.Contains("<SPAN itemprop=""抽樣數"">2</SPAN>", ReportText(outDir, "技術鑑定報告"))
 
-            Answering(Sub() Click(Find(Of Button)(form, "btnViewDigitContent")))
+            Answering(Sub() Click(Find(Of Button)(form, "btnViewDigitContent")), DialogResult.Yes)
             Assert.True(Find(Of Panel)(form, "pnlSubMenu1_1Content").Visible)
             Assert.Equal(CStr(sample.Rows(0)("FilePath")), Find(Of TextBox)(form, "txtCheckXMLPath").Text)
         End Using
@@ -156,12 +134,12 @@ Public Class AppraisalTests
             Application.DoEvents()
             Click(Find(Of Label)(form, "lblMenu2"))
             Appraise(form, pk, NewTempDir())
-            Answering(Sub() Click(Find(Of Label)(form, "lblSubMenu2_3")))
+            Answering(Sub() Click(Find(Of Label)(form, "lblSubMenu2_3")), DialogResult.Yes)
             Dim drawn = Function(byYear As Boolean, byPercent As Boolean, value As String) As Integer
                             Find(Of RadioButton)(form, If(byYear, "rbGroup1", "rbAll1")).Checked = True
                             Find(Of RadioButton)(form, If(byPercent, "rbRtype22", "rbRtype11")).Checked = True
                             Find(Of TextBox)(form, If(byPercent, "txPercent1", "txNum1")).Text = value
-                            Answering(Sub() Click(Find(Of Button)(form, "btnSampling")))
+                            Answering(Sub() Click(Find(Of Button)(form, "btnSampling")), DialogResult.Yes)
                             Return CType(Find(Of DataGrid)(form, "dgSample").DataSource, DataTable).Rows.Count
                         End Function
 
@@ -280,7 +258,7 @@ Public Class AppraisalTests
                 Click(Find(Of Button)(form, "btnHistoryQuery"))
                 Assert.Equal(1, CType(Find(Of DataGrid)(form, "dg2").DataSource, DataTable).Rows.Count)
                 Find(Of TextBox)(form, "txQueryOutPath").Text = again
-                Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "bnQueryReport")))
+                Dim msgs As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "bnQueryReport")), DialogResult.Yes)
                 Assert.Contains("已讀取電子檔案封裝檔數量：4", msgs(0))
                 Assert.Contains("產生鑑定報告完成!", msgs)
             End Using
@@ -350,14 +328,14 @@ Public Class AppraisalTests
             Dim run = Function(inDir As String, outDir As String) As List(Of String)
                           Find(Of TextBox)(form, "txInPath").Text = inDir
                           Find(Of TextBox)(form, "txOutPath").Text = outDir
-                          Return Answering(Sub() Click(Find(Of Button)(form, "btnCreatePlanNo")))
+                          Return Answering(Sub() Click(Find(Of Button)(form, "btnCreatePlanNo")), DialogResult.Yes)
                       End Function
             Assert.Equal({"待鑑定的電子檔案封裝檔路徑不可為空白"}, run("", NewTempDir()))
             Assert.Equal({"產出路徑不可為空白"}, run(MakePackages(), ""))
             Assert.Equal("", Find(Of TextBox)(form, "txPlanNo").Text)
 
             Click(Find(Of Label)(form, "lblSubMenu2_6"))
-            Dim report = Function() Answering(Sub() Click(Find(Of Button)(form, "bnQueryReport")))
+            Dim report = Function() Answering(Sub() Click(Find(Of Button)(form, "bnQueryReport")), DialogResult.Yes)
             Assert.Equal({"請輸入技術鑑定報告產生路徑"}, report())
             Find(Of TextBox)(form, "txQueryOutPath").Text = NewTempDir()
             Assert.Equal({"無查詢資料"}, report())

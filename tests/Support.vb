@@ -38,3 +38,31 @@ Friend Module Support
         End Using
     End Function
 End Module
+
+''' <summary>
+''' 測試中代使用者回答程式跳出的訊息框(MessageBox/MsgBox 在測試中會停住)：在 action 執行期間，
+''' 每個跳出的對話框都以 answer 關閉；傳回各訊息框的訊息文字
+''' </summary>
+Friend Module MessageBoxAnswers
+    Friend Function Answering(action As Action, Optional answer As DialogResult = DialogResult.No) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim t As New Timer With {.Interval = 200}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.Modal Then
+                                       Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                       seen.Add(If(text Is Nothing, f.Text, CStr(text.GetValue(f))))
+                                       f.DialogResult = answer
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return seen
+    End Function
+End Module
