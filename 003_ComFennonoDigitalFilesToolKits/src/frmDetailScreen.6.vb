@@ -447,7 +447,7 @@ Partial Public Class frmDetailScreen
                 If packetFiles.Contains(directory) = False Then
                     System.Windows.Forms.Application.DoEvents()
                     Dim DirStructureFile As New FileInfo(directory)
-                    Dim desFile As String = Path.Combine(desPath, bigPacketName, DirStructureFile.FullName.Substring(bigPacket.Length).TrimStart("\"c))
+                    Dim desFile As String = Path.Combine(desPath, bigPacketName, DirStructureFile.FullName.Substring(bigPacket.Length).TrimStart("\"c, "/"c))
                     My.Computer.FileSystem.CreateDirectory(Path.GetDirectoryName(desFile))
                     Using sourceStream As New FileStream(DirStructureFile.FullName, FileMode.Open)
                         Using targetStream As New FileStream(desFile, FileMode.Create)
