@@ -218,6 +218,19 @@ Public Class CheckTests
     End Sub
 
     <Fact>
+    Public Sub PackagingSettingsScreenShowsTheSavedPathsSoItCanSave()
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+            Click(Find(Of Label)(form, "lblMenu3"))
+            Click(Find(Of Label)(form, "lblSubMenu3_6"))
+            Assert.True(Find(Of GroupBox)(form, "gbSignMethod").Visible)
+            Assert.Equal("java", Find(Of TextBox)(form, "txtJAVAPath").Text)
+            Assert.NotEqual("", Find(Of TextBox)(form, "txtDTDPath").Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J8_SavedSettingsAreReadBackAfterARestartAndDefaultsCanBeRestored()
         Dim configFile As String = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).FilePath
         Dim saved As Byte() = File.ReadAllBytes(configFile)

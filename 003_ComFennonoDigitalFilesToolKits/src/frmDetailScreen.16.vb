@@ -453,6 +453,7 @@ Partial Public Class frmDetailScreen
     ''' menu.
     ''' </summary>
     Private Sub lblSubMenu3_6_Click(sender As Object, e As EventArgs) Handles lblSubMenu3_6.Click
+        lblSubMenu1_6_Click(sender, e)
         pnlSubMenu3_1Content.Visible = False
         pnlSubMenu3_2Content.Visible = False
         pnlSubMenu3_3Content.Visible = False
