@@ -36,14 +36,14 @@ Public Class PackagingTests
     ''' <summary>案卷 1 兩件、案卷 2 三件：案次號、目次號、收文號</summary>
     Private Shared ReadOnly Docs As String(,) = {{"1", "1", "1040000011"}, {"1", "2", "1040000012"}, {"2", "1", "1040000021"}, {"2", "2", "1040000022"}, {"2", "3", "1040000023"}}
 
-    ''' <summary>每件一個影像檔資料夾，各 2 個 TIFF 檔，資料夾名稱依對應規則</summary>
+    ''' <summary>每件一個影像檔資料夾，各 2 個 TIFF 檔(P2.TIF 先寫、副檔名大寫，P1.tif)，資料夾名稱依對應規則</summary>
     Private Shared Sub WriteImages(imgDir As String, folderName As Func(Of Integer, String))
         For i As Integer = 0 To Docs.GetLength(0) - 1
             Dim dir As String = Path.Combine(imgDir, folderName(i))
             Directory.CreateDirectory(dir)
-            For p As Integer = 1 To 2
+            For p As Integer = 2 To 1 Step -1
                 Using bmp As New Bitmap(16, 16)
-                    bmp.Save(Path.Combine(dir, "P" & p & ".tif"), ImageFormat.Tiff)
+                    bmp.Save(Path.Combine(dir, "P" & p & If(p = 2, ".TIF", ".tif")), ImageFormat.Tiff)
                 End Using
             Next
         Next
@@ -94,6 +94,10 @@ Public Class PackagingTests
         Assert.Single(Directory.GetFiles(out, "MetaData.XML", SearchOption.AllDirectories))
         Assert.Single(Directory.GetFiles(out, "TRANSFER_ENVE.XML", SearchOption.AllDirectories))
         Assert.DoesNotContain("發生錯誤", File.ReadAllText(Directory.GetFiles(dir, "*.log").Single()))
+        For Each p As String In Packages(dir)
+            Dim text As String = File.ReadAllText(p)
+            Assert.InRange(text.IndexOf("P1.TIF"), 0, text.IndexOf("P2.TIF"))
+        Next
 
         ' 檢測(J1)：如使用者以「更新白名單」裝入卡片替身寫出的、含測試CA的 CAWHITELIST.XML
         Dim datas As String = Path.Combine(Application.StartupPath, "Datas")

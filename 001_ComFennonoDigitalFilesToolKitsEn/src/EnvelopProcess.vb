@@ -246,9 +246,9 @@ Public Class EnvelopProcess
                 Log.AddLog("文號「" & strDocNo & "」對應的「待封裝電子檔案(路徑：" & strDigitFilePath & ")」找不到資料夾，忽略不處理")
                 Return
             Else
-                Dim tifFiles() As String = Directory.GetFiles(strDigitFilePath, "*.tif")
+                Dim tifFiles() As String = FilesWithExtension(strDigitFilePath, ".tif")
                 If tifFiles.Length = 0 Then
-                    tifFiles = Directory.GetFiles(strDigitFilePath, "*.pdf")
+                    tifFiles = FilesWithExtension(strDigitFilePath, ".pdf")
                 End If
                 Dim tifianumber As Integer = tifFiles.Length
                 If tifFiles.Length > 0 Then
@@ -1456,6 +1456,13 @@ Public Class EnvelopProcess
 
     Public Function GetErrorMsg() As String
         Return m_ErrorMsg
+    End Function
+
+    ''' <summary>
+    ''' 資料夾中副檔名相符(不分大小寫)的檔案，依檔名排序
+    ''' </summary>
+    Private Shared Function FilesWithExtension(ByVal folder As String, ByVal extension As String) As String()
+        Return Directory.GetFiles(folder).Where(Function(f) Path.GetExtension(f).Equals(extension, StringComparison.OrdinalIgnoreCase)).OrderBy(Function(f) f, StringComparer.OrdinalIgnoreCase).ToArray()
     End Function
     Public Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
         target = value
