@@ -227,6 +227,7 @@ Public Class PackagingTests
             Find(Of TextBox)(form, "txtLogPath").Text = dir
             ' 測試程式帶參數執行時，程式把它們當成自己的命令列，PIN 碼便取自命令列模式 3 設定的 password
             GetType(frmDetailScreen).GetField("password", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, "0000")
+            Find(Of RadioButton)(form, "rbSha1").Checked = True
             user.Start()
             Try
                 Click(Find(Of Button)(form, "btnStartEnvelop"))
@@ -240,5 +241,7 @@ Public Class PackagingTests
         Dim pkg As New Xml.XmlDocument With {.XmlResolver = Nothing}
         pkg.Load(fixedDoc)
         Assert.Equal("補正的案由", pkg.SelectSingleNode("//詮釋資料/案件/案由").InnerText)
+        ' 選擇 SHA1 的封裝檔，簽章以 SHA1 計算，驗章通過
+        Assert.Equal(0, New XMLFile(fixedDoc, False, True).xMLFile驗證結果 And EnumModule.XMLFile驗證結果.簽章錯誤)
     End Sub
 End Class

@@ -1369,7 +1369,7 @@ Public Class EnvelopProcess
                 vCsp.KeyPassword = vString
 
                 Dim vProvider As New RSACryptoServiceProvider(vCsp)
-                Dim SignData_Hash() As Byte = vProvider.SignData(byteSignedInfo, "SHA256")
+                Dim SignData_Hash() As Byte = vProvider.SignData(byteSignedInfo, If(isSha1, "SHA1", "SHA256"))
                 Dim strHash As String = Convert.ToBase64String(SignData_Hash)
 
                 Return strHash
@@ -1377,7 +1377,7 @@ Public Class EnvelopProcess
 
                 Dim oX509Cert As X509Certificate2 = vSc.Certificates.Find(X509FindType.FindBySubjectName, "gtestca.nat.gov.tw", False)(0)
                 Dim csp As RSACryptoServiceProvider = CType(oX509Cert.PrivateKey, RSACryptoServiceProvider)
-                Dim signature As Byte() = csp.SignData(byteSignedInfo, "SHA256")
+                Dim signature As Byte() = csp.SignData(byteSignedInfo, If(isSha1, "SHA1", "SHA256"))
                 Dim str As String = Convert.ToBase64String(signature)
                 vSc.Close()
 
@@ -1412,7 +1412,7 @@ Public Class EnvelopProcess
 
                 vProvider = New RSACryptoServiceProvider(vCsp)
 
-                Dim SignByte As Byte() = vProvider.SignData(byteSignedInfo, "SHA256")
+                Dim SignByte As Byte() = vProvider.SignData(byteSignedInfo, If(isSha1, "SHA1", "SHA256"))
                 Dim retSignValue As String = Convert.ToBase64String(SignByte)
 
                 Return retSignValue
