@@ -46,6 +46,8 @@ Public Class DecryptTests
     ''' 以封裝作業(選「是否加密：是」與受移轉機關憑證)封裝一件兩頁的案件，傳回媒體封裝檔；影像檔在 dir\img\1040000011
     ''' </summary>
     Private Shared Function PackageFor(dir As String, receiverCert As String) As String
+        ' 封裝以卡片簽章：卡片替身須已建立
+        Dim unusedCard As String = CardFolder.Value
         File.WriteAllText(Path.Combine(dir, "case.xml"), "<ROWSET><案卷><年度號>104</年度號><分類號>0101</分類號><案次號>1</案次號><案名>測試案</案名><保存年限>10</保存年限><密等 代碼=""1""/></案卷></ROWSET>")
         File.WriteAllText(Path.Combine(dir, "doc.xml"), "<ROWSET><案件><年度號>104</年度號><分類號>0101</分類號><案次號>1</案次號><卷次號>1</卷次號><目次號>1</目次號><案由>案由</案由>" &
                           "<文件產生日期>1040101</文件產生日期><收文字號><文字>府授字第1040000011號</文字></收文字號><密等 代碼=""1""/><數量>2</數量></案件></ROWSET>")
