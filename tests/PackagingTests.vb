@@ -188,7 +188,7 @@ Public Class PackagingTests
     End Sub
 
     <Fact>
-    Public Sub MissingRequiredFieldIsAskedForAndTheAnswerIsPackaged()
+    Public Sub MissingRequiredFieldIsAskedForTheAnswerIsPackagedAndTheLogOpens()
         Dim dir As String = NewTempDir()
         WriteXmlMetadata(dir, 1)
         WriteImages(Path.Combine(dir, "img"), Function(i) Docs(i, 2))
@@ -234,6 +234,11 @@ Public Class PackagingTests
             Finally
                 user.Dispose()
             End Try
+
+            ' J19：檢視紀錄檔交付開啟的是這次封裝寫在紀錄檔路徑下的紀錄檔
+            Dim logFile As String = Opened(Sub() Click(Find(Of Label)(form, "lblSubMenu3_5")))
+            Assert.Equal(dir, Path.GetDirectoryName(logFile))
+            Assert.NotEmpty(File.ReadAllText(logFile))
         End Using
 
         Assert.True(fixFormSeen)

@@ -37,6 +37,28 @@ Friend Module Support
             Return p.ExitCode
         End Using
     End Function
+
+    ''' <summary>
+    ''' 桌面開啟檔案的程式換成只記下檔名的 xdg-open(放在 PATH 最前面)；執行 action，傳回它被交付開啟的檔案
+    ''' </summary>
+    Friend Function Opened(action As Action) As String
+        Dim dir As String = NewTempDir()
+        Dim record As String = Path.Combine(dir, "opened.txt")
+        File.WriteAllText(Path.Combine(dir, "xdg-open"), "#!/bin/sh" & vbLf & "printf '%s' ""$1"" > """ & record & ".tmp"" && mv """ & record & ".tmp"" """ & record & """" & vbLf)
+        Process.Start(New ProcessStartInfo("chmod", "+x """ & Path.Combine(dir, "xdg-open") & """") With {.UseShellExecute = False}).WaitForExit()
+        Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", dir & ":" & oldPath)
+        Try
+            action()
+            Dim giveUp As Date = Now.AddSeconds(20)
+            While Not File.Exists(record) AndAlso Now < giveUp
+                Threading.Thread.Sleep(100)
+            End While
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+        Return If(File.Exists(record), File.ReadAllText(record), Nothing)
+    End Function
 End Module
 
 ''' <summary>

@@ -52,4 +52,15 @@ Public Module PublicFunctions
         Dim n As Integer
         Return Integer.TryParse(argStr, n) AndAlso n > 0
     End Function
+
+    ''' <summary>
+    ''' 以關聯的程式開啟檔案。Mono 的 Process.Start(檔案) 在 Unix 上不會交給 xdg-open(存取被拒)，故在該處直接交給它
+    ''' </summary>
+    Public Sub OpenDocument(ByVal argPath As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & argPath.Replace("\", "/") & """")
+        Else
+            Process.Start(argPath)
+        End If
+    End Sub
 End Module

@@ -653,7 +653,7 @@ Partial Public Class XMLFile
     Private Sub openExtFile(ByVal filePath As String)
 
         Try
-            Process.Start(filePath)
+            OpenDocument(filePath)
         Catch ex As Win32Exception
             Dim str As String = "沒有關聯的應用程式"
 

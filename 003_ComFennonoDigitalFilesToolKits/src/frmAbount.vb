@@ -14,7 +14,7 @@ Public Class frmAbount
 
     If File.Exists(版本資訊於那個檔案中) Then
       ' Opens the text file with the program Windows associates with it.
-      System.Diagnostics.Process.Start(版本資訊於那個檔案中)
+      Entity.OpenDocument(版本資訊於那個檔案中)
     Else
       MessageBox.Show("目前無版本資訊檔可檢視")
     End If

@@ -417,7 +417,7 @@ Partial Public Class frmDetailScreen
 
             ' Opens the PDF with whatever program the shell associates with it; a failure to
             ' launch is ignored without a message.
-            System.Diagnostics.Process.Start(Application.StartupPath & "\" & "電子封裝檔工具箱安裝及操作手冊V4_8_9.pdf")
+            Entity.OpenDocument(Application.StartupPath & "\" & "電子封裝檔工具箱安裝及操作手冊V4_8_9.pdf")
         Catch ex As Exception
 
         End Try

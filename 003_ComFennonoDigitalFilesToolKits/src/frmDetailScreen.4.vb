@@ -266,7 +266,7 @@ Partial Public Class frmDetailScreen
         ' The log file opens in its associated program only when a log object exists, it has a
         ' file name, and that file is on disk.
         If Not log Is Nothing AndAlso log.LogFileName <> "" AndAlso File.Exists(log.LogFileName) Then
-            System.Diagnostics.Process.Start(log.LogFileName)
+            OpenDocument(log.LogFileName)
         Else
             MessageBox.Show("目前無紀錄檔可檢視，請先執行封裝再檢視紀錄檔")
         End If

@@ -202,7 +202,7 @@ Partial Public Class frmDetailScreen
         Dim byteCert As Byte() = tempCERT.GetRawCertData()
         tempStream.Write(byteCert, 0, byteCert.Length)
         tempStream.Close()
-        System.Diagnostics.Process.Start(AppSettings.datasPath + "\tmp.cer")
+        OpenDocument(AppSettings.datasPath + "\tmp.cer")
     End Sub
 
     Private Sub frmDetailScreen_StyleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.StyleChanged
@@ -265,7 +265,7 @@ Partial Public Class frmDetailScreen
 
     Private Sub openExtFile(ByVal filePath As String)
         Try
-            System.Diagnostics.Process.Start(filePath)
+            OpenDocument(filePath)
         Catch ex As System.ComponentModel.Win32Exception 'error在沒有關聯的程式來開啟的時候
             Dim aplicationNotAssociated As String = "沒有關聯的應用程式"
             If Not File.Exists(filePath) Then
