@@ -76,6 +76,19 @@ Public Class BrowseTests
         End Using
     End Sub
 
+    ''' <summary>Mono reads 0 dpi where a page carries no resolution; GDI+ reads 96</summary>
+    <Fact>
+    Public Sub PagesWithoutAResolutionAreShownAndPaged()
+        Using form As New frmDetailScreen()
+            Dim viewer As Viewer = OpenImageNode(form, 0)
+            Dim page1 As Color = Centre(viewer)
+
+            Click(Find(Of Button)(form, "buttonNextPage"))
+
+            Assert.NotEqual(page1, Centre(viewer))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub CommentAndDiNodesShowTheirPanels()
         Using form As New frmDetailScreen()
@@ -103,16 +116,16 @@ Public Class BrowseTests
     ''' Checks the package through the main window, selects its sign step and then the 簽核文稿
     ''' node, whose page file is a 3-page TIFF.
     ''' </summary>
-    Private Function OpenImageNode(form As frmDetailScreen) As Viewer
-        Dim steps As TreeView = CheckPackage(form, NewTempDir())
+    Private Function OpenImageNode(form As frmDetailScreen, Optional dpi As Integer = 150) As Viewer
+        Dim steps As TreeView = CheckPackage(form, NewTempDir(), dpi)
         steps.SelectedNode = NodeNamed(steps, "簽核文稿")
         Application.DoEvents()
         Return Find(Of Viewer)(form, "picViewer")
     End Function
 
-    Private Function CheckPackage(form As frmDetailScreen, dir As String) As TreeView
+    Private Function CheckPackage(form As frmDetailScreen, dir As String, Optional dpi As Integer = 150) As TreeView
         Dim di As String = Path.GetFileName(dir) & ".di"
-        WriteTiff(Path.Combine(dir, "pages.tif"), 40, 200, 120)
+        WriteTiff(Path.Combine(dir, "pages.tif"), dpi, 40, 200, 120)
         File.WriteAllText(Path.Combine(dir, di), "<?xml version=""1.0"" encoding=""UTF-8""?><!DOCTYPE 函 SYSTEM ""99_di_utf8.dtd""><函><發文機關>測試機關</發文機關><受文者>測試單位</受文者><發文日期>1100824</發文日期><發文字號>測字第1號</發文字號><主旨>瀏覽測試</主旨></函>", Encoding.UTF8)
         Dim xml As String = Path.Combine(dir, "package.xml")
         File.WriteAllText(xml,
@@ -153,10 +166,10 @@ Public Class BrowseTests
     End Sub
 
     ''' <summary>
-    ''' A multi-page TIFF of flat grey pages (8-bit, uncompressed, 150 dpi), one page per grey
+    ''' A multi-page TIFF of flat grey pages (8-bit, uncompressed, dpi as given), one page per grey
     ''' level: Mono's System.Drawing cannot write multi-page TIFFs.
     ''' </summary>
-    Private Shared Sub WriteTiff(path As String, ParamArray greys As Byte())
+    Private Shared Sub WriteTiff(path As String, dpi As Integer, ParamArray greys As Byte())
         Const entries As Integer = 12
         Using w As New BinaryWriter(File.Create(path))
             w.Write(New Byte() {&H49, &H49, 42, 0})
@@ -178,7 +191,7 @@ Public Class BrowseTests
                     w.Write(e(2))
                 Next
                 w.Write(nextIfd)
-                w.Write(New Integer() {150, 1, 150, 1}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
+                w.Write(New Integer() {dpi, 1, dpi, 1}.SelectMany(AddressOf BitConverter.GetBytes).ToArray())
                 w.Write(Enumerable.Repeat(greys(i), PageWidth * PageHeight).ToArray())
             Next
         End Using

@@ -273,6 +273,22 @@ Public Class CheckTests
     End Sub
 
     <Fact>
+    Public Sub SwitchingOCSPAfterASingleFileCheckChecksThatFileAgain()
+        Dim pkg As String = WritePackage(NewTempDir(), "A0007")
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+            CheckPath(form, pkg, False)
+            Click(Find(Of Label)(form, "lblSubMenu1_6"))
+
+            Assert.Empty(Answering(Sub() Find(Of RadioButton)(form, "rbtOCSP_True").Checked = True, DialogResult.OK))
+
+            Assert.Equal("A0007O.XML", Find(Of TreeView)(form, "treeViewFiles").SelectedNode.Text)
+            Assert.True(Find(Of Panel)(form, "pnlSubMenu1_1Content").Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RenewRefusesAWhiteListNotNamedCAWhiteList()
         Dim other As String = Path.Combine(NewTempDir(), "MyList.xml")
         File.Copy(_ca.WriteWhiteList(NewTempDir()), other)

@@ -70,7 +70,9 @@ Partial Public Class XMLFile
             image.Save(fs, System.Drawing.Imaging.ImageFormat.Bmp)
 
             resultImage = Image.FromStream(fs)
-            ' Mono's BMP round trip loses the resolution, which makeImage copies; the page keeps the source's.
+            ' Mono's BMP round trip loses the resolution, which makeImage copies; the page keeps the source's,
+            ' or 96 dpi (as GDI+ reports for an image without resolution) where Mono reads 0.
+            If image.HorizontalResolution = 0 Then DirectCast(image, Bitmap).SetResolution(96, 96)
             DirectCast(resultImage, Bitmap).SetResolution(image.HorizontalResolution, image.VerticalResolution)
 
             Return resultImage
@@ -242,6 +244,7 @@ Partial Public Class XMLFile
             ' Drawing onto a new 32bpp ARGB bitmap lets Graphics work even when the source uses an
             ' indexed pixel format. Copying the source DPI makes DrawImage at a point copy the
             ' page pixel for pixel, so annotation coordinates map to source pixels.
+            If pageImage.HorizontalResolution = 0 Then pageImage.SetResolution(96, 96)
             outImage = New Bitmap(pageImage.Width, pageImage.Height, Imaging.PixelFormat.Format32bppArgb)
             outImage.SetResolution(pageImage.HorizontalResolution, pageImage.VerticalResolution)
             ' The shared watermark image is given the page's resolution.

@@ -185,6 +185,7 @@ Partial Public Class XMLFile
 
             ' The page is copied into a 32bpp ARGB bitmap at the source resolution, so the source
             ' can be disposed right after drawing.
+            If img.HorizontalResolution = 0 Then img.SetResolution(96, 96)
             result = New Bitmap(img.Width, img.Height, Imaging.PixelFormat.Format32bppArgb)
             result.SetResolution(img.HorizontalResolution, img.VerticalResolution)
 

@@ -21,6 +21,8 @@ Public Class frmAbount
   End Sub
 
     Private Sub frmAbount_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-
+        ' Under Mono the window keeps the size it had when ClientSize was set, before Text gave it a
+        ' caption, so the caption was taken out of the client area: the designed height is given back.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Me.ClientSize = New Size(Me.ClientSize.Width, Me.ClientSize.Height + SystemInformation.CaptionHeight)
     End Sub
 End Class

@@ -221,9 +221,7 @@ Partial Public Class frmDetailScreen
                 _XMLFileCollection.Clear()
                 checkDirectory(fpath, treeViewFiles.Nodes)
             Else
-                ' A file root is reloaded by its node Text, whereas the signature handler uses
-                ' xmlFile.fileName.
-                checkFile(treeViewFiles.Nodes(0).Text)
+                checkFile(TryCast(treeViewFiles.Nodes(0), XMLFileTreeNode).xmlFile.fileName)
             End If
 
             pnlSubMenu1_1Content.Visible = True

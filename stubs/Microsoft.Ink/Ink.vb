@@ -1,5 +1,6 @@
 ' A stand-in for the Microsoft.Ink library (Tablet PC ink), written for this project.
-' It decodes no ink: an ink object renders as a blank image of its size.
+' It decodes no ink: Save gives back bytes loaded as a GIF unchanged, and any other ink as a blank
+' white GIF of 1 by 1 pixel.
 Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.Drawing.Imaging
@@ -34,8 +35,7 @@ Namespace Microsoft.Ink
 
         ''' <summary>
         ''' Bytes that were loaded as a GIF are returned as they were loaded. Any other ink is a
-        ''' blank white GIF of its bounding size; with no strokes that is the smallest image, 1 by
-        ''' 1 pixel.
+        ''' blank white GIF of 1 by 1 pixel.
         ''' </summary>
         Public Function Save(ByVal format As PersistenceFormat) As Byte()
             If IsGif(_data) Then
