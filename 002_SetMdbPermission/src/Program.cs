@@ -21,10 +21,10 @@ namespace SetMdbPermission
             File.SetAccessControl(FileName, FileSecurity);
             FileName = Exepath + @"\Datas\tmp.cer";
             FileSecurity = File.GetAccessControl(FileName);
-            FileSecurity.AddAccessRule(new FileSystemAccessRule("Everyone", FileSystemRights.FullControl, AccessControlType.Allow));
+            FileSecurity.AddAccessRule(new FileSystemAccessRule("Users", FileSystemRights.FullControl, AccessControlType.Allow));
             File.SetAccessControl(FileName, FileSecurity);
             FileName = Exepath;
-            AddDirectorySecurity(FileName + @"\Datas","Everyone",FileSystemRights.FullControl, AccessControlType.Allow);
+            AddDirectorySecurity(FileName + @"\Datas","Users",FileSystemRights.Modify, AccessControlType.Allow);
             AddDirectorySecurity(FileName,"Users",FileSystemRights.FullControl, AccessControlType.Allow);
 
         }
