@@ -6,7 +6,7 @@ Imports Com.Fennono.DigitalFilesToolKits
 Imports Com.Fennono.DigitalFilesToolKits.Module1
 
 ''' <summary>
-''' 技術鑑定(J10–J14)：待鑑定清冊、鑑定報告、抽樣、鑑定環境與下拉選單、歷程與查詢
+''' 技術鑑定：待鑑定清冊、鑑定報告、抽樣、鑑定環境與下拉選單、歷程與查詢
 ''' </summary>
 Public Class AppraisalTests
 

@@ -3,7 +3,7 @@ Imports System.Text
 Imports Com.Fennono.DigitalFilesToolKits
 
 ''' <summary>
-''' J2 瀏覽：檢測封裝檔後，在 treeViewSignSteps 選節點看頁面、翻頁、縮放、貼式物件、文書本文檔與簽核意見
+''' 瀏覽：檢測封裝檔後，在 treeViewSignSteps 選節點看頁面、翻頁、縮放、貼式物件、文書本文檔與簽核意見
 ''' </summary>
 Public Class BrowseTests
     <Fact>

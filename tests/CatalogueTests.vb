@@ -3,7 +3,7 @@ Imports System.Xml
 Imports Com.Fennono.DigitalFilesToolKits
 
 ''' <summary>
-''' 封裝作業 → 批次加入附註項(J16)、批次修改分類號(J17)：附件七檔案目錄與附件八分類表經 DTD 資料夾載入，
+''' 封裝作業 → 批次加入附註項、批次修改分類號：附件七檔案目錄與附件八分類表經 DTD 資料夾載入，
 ''' 改好另存新檔
 ''' </summary>
 Public Class CatalogueTests

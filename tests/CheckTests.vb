@@ -61,7 +61,7 @@ Public NotInheritable Class ThrowawayCA
 End Class
 
 ''' <summary>
-''' J1 檢測封裝檔、J3 命令列檢測、J8 系統設定與CA白名單
+''' 檢測封裝檔、命令列檢測、系統設定與CA白名單
 ''' </summary>
 Public Class CheckTests
     Implements IClassFixture(Of ThrowawayCA)

@@ -6,7 +6,7 @@ Imports System.Xml
 Imports Com.Fennono.DigitalFilesToolKits
 
 ''' <summary>
-''' 工具箱的數位信封解密(J9)：以封裝作業(J15)加密給受移轉機關憑證的封裝檔，用卡片(替身)的私鑰解密
+''' 工具箱的數位信封解密：以封裝作業加密給受移轉機關憑證的封裝檔，用卡片(替身)的私鑰解密
 ''' </summary>
 Public Class DecryptTests
     ''' <summary>卡片替身寫出的資料夾(card_enc.cer 為卡片的加密憑證)；卡片金鑰與憑證已有則沿用</summary>

@@ -4,7 +4,7 @@ Imports Com.Fennono.DigitalFilesToolKits
 Imports Com.Fennono.DigitalFilesToolKits.DataAcess
 
 ''' <summary>
-''' 文書檔案檢測(J4)：選單1 → 文書檔案檢測，以 DIChecker 依 DOCTYPE 所指 DTD 檢測 DI/DM/CO，
+''' 文書檔案檢測：選單1 → 文書檔案檢測，以 DIChecker 依 DOCTYPE 所指 DTD 檢測 DI/DM/CO，
 ''' DI 轉 PDF 預覽，每次檢測寫一筆 Files 紀錄
 ''' </summary>
 Public Class DocumentCheckTests

@@ -22,7 +22,7 @@ Public Class CardFixture
 End Class
 
 ''' <summary>
-''' 封裝作業(J15)：詮釋資料與影像檔，封裝成電子檔案封裝檔、媒體封裝檔與移轉封裝檔
+''' 封裝作業：詮釋資料與影像檔，封裝成電子檔案封裝檔、媒體封裝檔與移轉封裝檔
 ''' </summary>
 Public Class PackagingTests
     Implements IClassFixture(Of CardFixture)
@@ -99,7 +99,7 @@ Public Class PackagingTests
             Assert.InRange(text.IndexOf("P1.TIF"), 0, text.IndexOf("P2.TIF"))
         Next
 
-        ' 檢測(J1)：如使用者以「更新白名單」裝入卡片替身寫出的、含測試CA的 CAWHITELIST.XML
+        ' 檢測：如使用者以「更新白名單」裝入卡片替身寫出的、含測試CA的 CAWHITELIST.XML
         Dim datas As String = Path.Combine(Application.StartupPath, "Datas")
         File.Copy(Path.Combine(card.Folder, "CAWHITELIST.XML"), Path.Combine(datas, "CAWhiteList.xml"), True)
         Using sha1 As New Security.Cryptography.SHA1Managed()
@@ -235,7 +235,7 @@ Public Class PackagingTests
                 user.Dispose()
             End Try
 
-            ' J19：檢視紀錄檔交付開啟的是這次封裝寫在紀錄檔路徑下的紀錄檔
+            ' 檢視紀錄檔交付開啟的是這次封裝寫在紀錄檔路徑下的紀錄檔
             Dim logFile As String = Opened(Sub() Click(Find(Of Label)(form, "lblSubMenu3_5")))
             Assert.Equal(dir, Path.GetDirectoryName(logFile))
             Assert.NotEmpty(File.ReadAllText(logFile))

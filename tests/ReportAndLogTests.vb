@@ -12,7 +12,7 @@ Imports Microsoft.Reporting.WinForms
 
 
 ''' <summary>
-''' 檢測統計報表(J5)、檢測紀錄(J6)、檢測紀錄查詢(J7)、移轉(交)封裝檔檢測(J18)
+''' 檢測統計報表、檢測紀錄、檢測紀錄查詢、移轉(交)封裝檔檢測
 ''' </summary>
 ''' <remarks>
 ''' The packages are made here as EnvelopProcess writes them, unsigned (SignatureValue empty) and
@@ -58,7 +58,7 @@ Public Class ReportAndLogTests
 
     <Fact>
     Public Sub SessionReportListsTheCheckedFilesByResultWithStatistics()
-        ' Lower-case .xml: the folder check (J1) lists *.xml, which is case-sensitive under Mono.
+        ' Lower-case .xml: the folder check lists *.xml, which is case-sensitive under Mono.
         Dim dir As String = TempDir()
         Dim good1 As String = WritePackage(Path.Combine(dir, "a"), "DOC001", "1", "001", ".xml")
         Dim good2 As String = WritePackage(Path.Combine(dir, "b"), "DOC002", "1", "002", ".xml")

@@ -11,7 +11,7 @@
 '     card keys and put in the user's My store with their private keys linked.
 ' It writes into the given folder (default: the current folder) the CA certificate (TESTGCA.cer),
 ' the two card certificates (card_sign.cer, card_enc.cer: the receiver certificate for encrypted
-' packages) and CAWHITELIST.XML listing the test CA, for the CA whitelist renewal (J8).
+' packages) and CAWHITELIST.XML listing the test CA, for the CA whitelist renewal.
 ' A software key has no PIN: whatever PIN the program is given, the key is used.
 ' Usage: mono HiCOSCard.exe [folder]
 Imports System.IO
