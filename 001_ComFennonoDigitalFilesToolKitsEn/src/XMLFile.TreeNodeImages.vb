@@ -17,7 +17,7 @@ Partial Public Class XMLFile
             End Try
             Dim fileInfo As New System.IO.FileInfo(fileName)
             ' The extension is upper-cased, so ".tif", ".TIF" and ".Tiff" all match.
-            If fileInfo.Extension.ToUpper().ToString() = ".TIF" Or fileInfo.Extension.ToUpper().ToString() = ".TIFF" Then
+            If fileInfo.Extension.ToUpper() = ".TIF" Or fileInfo.Extension.ToUpper() = ".TIFF" Then
                 Dim stn As New ScanImageTreeNode(fileName, Me)
                 spgtn.Nodes.Add(stn)
             Else
@@ -40,7 +40,7 @@ Partial Public Class XMLFile
 
             End Try
             Dim fileInfo As New System.IO.FileInfo(fileName)
-            If fileInfo.Extension.ToUpper().ToString() = ".TIF" Or fileInfo.Extension.ToUpper().ToString() = ".TIFF" Then
+            If fileInfo.Extension.ToUpper() = ".TIF" Or fileInfo.Extension.ToUpper() = ".TIFF" Then
                 Dim sdn As New ScanImageDataNode(fileName, Me)
                 spgdn.DataNodes.Add(sdn)
             Else
