@@ -481,6 +481,8 @@ Public Class imageUtil
             'param-name: imageAttr 指定含有映像屬性之色彩和灰階資訊的 ImageAttributes。
             gra.DrawImage(chgbit, rec, 0, 0, img.Width, img.Height, GraphicsUnit.Pixel, ia)
             gra.Dispose()
+            ia.Dispose()
+            chgbit.Dispose()
             Return True
         Catch
             Return False
@@ -526,15 +528,16 @@ Public Class imageUtil
         '存檔的部分可參考http://msdn.microsoft.com/zh-tw/ms840063%28v=office.11%29.aspx
         saveByte = loadedInk.Save(Microsoft.Ink.PersistenceFormat.Gif)
         saveStream.Write(saveByte, 0, saveByte.Length)
+        saveStream.Position = 0
         inImage = (TryCast(Image.FromStream(saveStream), Bitmap))
-        saveStream.Close()
-        saveStream.Dispose()
         g.DrawImage(inImage, 0, 0)
         ' Drawing inkBitMap offset by inPoint onto a canvas of the same size clips whatever
         ' extends past width or height.
         Dim pic As New Bitmap(width, height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         inkBitMap.MakeTransparent()
         inImage.Dispose()
+        saveStream.Close()
+        saveStream.Dispose()
         g.Dispose()
         g = System.Drawing.Graphics.FromImage(pic)
         ' After the deletions Strokes(0) is the single remaining stroke, so its Transparency
@@ -545,9 +548,9 @@ Public Class imageUtil
             cm.Matrix00 = 1
             cm.Matrix11 = 1
             cm.Matrix22 = 1
-            ' Only the alpha channel is scaled. Transparency 51 gives 51 / 255 = 0.2, so every
-            ' pixel's alpha is multiplied by 0.2.
-            cm.Matrix33 = Convert.ToSingle(loadedInk.Strokes(0).DrawingAttributes.Transparency) / 255.0F
+            ' Only the alpha channel is scaled. Transparency 51 gives (255 - 51) / 255 = 0.8, so every
+            ' pixel's alpha is multiplied by 0.8.
+            cm.Matrix33 = (255.0F - Convert.ToSingle(loadedInk.Strokes(0).DrawingAttributes.Transparency)) / 255.0F
             cm.Matrix44 = 1
             imgAttr.SetColorMatrix(cm, System.Drawing.Imaging.ColorMatrixFlag.Default, System.Drawing.Imaging.ColorAdjustType.Bitmap)
             g.DrawImage(inkBitMap, _
