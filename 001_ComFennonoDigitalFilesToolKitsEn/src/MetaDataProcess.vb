@@ -226,7 +226,7 @@ Public Class MetaDataProcess
                                         Dim DocAttDR As DataRow
                                         DocAttDR = m_DataSet.Tables("案件附件檔案").NewRow
                                         DocAttDR("DocNo") = tmpCaseNo
-                                        Dim eleName As IEnumerable(Of XElement) = eleAtt.ToList()(0).Descendants.Where(Function(g1) g1.Name = "附件名稱")
+                                        Dim eleName As IEnumerable(Of XElement) = eleAtt.ToList()(intC).Descendants.Where(Function(g1) g1.Name = "附件名稱")
                                         ' A missing 附件名稱 element leaves AttFileName null; an
                                         ' empty one stores "".
                                         If eleName.Count > 0 Then
@@ -236,7 +236,7 @@ Public Class MetaDataProcess
                                                 DocAttDR("AttFileName") = ""
                                             End If
                                         End If
-                                        Dim eleNumber As IEnumerable(Of XElement) = eleAtt.ToList()(0).Descendants.Where(Function(g1) g1.Name = "附件數量")
+                                        Dim eleNumber As IEnumerable(Of XElement) = eleAtt.ToList()(intC).Descendants.Where(Function(g1) g1.Name = "附件數量")
                                         If eleNumber.Count > 0 Then
                                             If eleNumber.ToList()(0).Value <> "" Then
                                                 DocAttDR("AttFileNumber") = eleNumber.ToList()(0).Value.ToString
@@ -311,11 +311,11 @@ Public Class MetaDataProcess
                                 If eleAtt.Count > 0 Then
                                     If eleAtt.ToList()(0).HasElements Then
                                         '單一附件資料中的數量
-                                        For intC As Integer = 0 To eleAtt.ToList()(0).Elements.ToList.Count - 1
+                                        For intC As Integer = 0 To eleAtt.Count - 1
                                             Dim DocAttDR As DataRow
                                             DocAttDR = m_DataSet.Tables("案件附件檔案").NewRow
                                             DocAttDR("DocNo") = tmpCaseNo
-                                            Dim eleName As IEnumerable(Of XElement) = eleAtt.ToList()(0).Descendants.Where(Function(g1) g1.Name = "附件名稱")
+                                            Dim eleName As IEnumerable(Of XElement) = eleAtt.ToList()(intC).Descendants.Where(Function(g1) g1.Name = "附件名稱")
                                             If eleName.Count > 0 Then
                                                 If eleName.ToList()(0).Value <> "" Then
                                                     DocAttDR("AttFileName") = eleName.ToList()(0).Value.ToString
@@ -323,7 +323,7 @@ Public Class MetaDataProcess
                                                     DocAttDR("AttFileName") = ""
                                                 End If
                                             End If
-                                            Dim eleNumber As IEnumerable(Of XElement) = eleAtt.ToList()(0).Descendants.Where(Function(g1) g1.Name = "附件數量")
+                                            Dim eleNumber As IEnumerable(Of XElement) = eleAtt.ToList()(intC).Descendants.Where(Function(g1) g1.Name = "附件數量")
                                             If eleNumber.Count > 0 Then
                                                 If eleNumber.ToList()(0).Value <> "" Then
                                                     DocAttDR("AttFileNumber") = eleNumber.ToList()(0).Value.ToString
@@ -523,8 +523,8 @@ Public Class MetaDataProcess
                     strLine = DocCSV.ReadLine()
                     ' Fields are split on every comma, so a value containing a comma changes
                     ' the count and the line is skipped by the check below. Data lines here
-                    ' lose single quotes, while the two-file reader removes double quotes.
-                    strArrayCol = strLine.Replace("'", "").Split(",")
+                    ' lose single and double quotes.
+                    strArrayCol = strLine.Replace("'", "").Replace("""", "").Split(",")
 
                     If AttFileNumber <> strArrayCol.Length Then
                         Log.AddLog("資料長度和欄位長度不一致 [" & strArrayCol(0) & "]")
@@ -784,6 +784,7 @@ Public Class MetaDataProcess
             AttDocDV.Sort = "年度號 , 分類號 , 案次號 , 文件產生日期"
             For intA As Integer = 0 To AttCasePK.Count - 1
                 AttCaseP = AttCasePK(intA)
+                tmpArrList.Clear()
 
                 ' A key value holding a single quote makes this filter expression invalid. The
                 ' exception ends the whole loop and is kept only in m_ErrorMsg.
@@ -818,11 +819,8 @@ Public Class MetaDataProcess
                     AttCaseDR("數量") = tmpArrList.Count
                     AttCaseDR("計量單位") = "卷"
                     AttCaseDR("案情摘要") = AttDocDV(0).Item("案名")
-                    If IsDBNull(AttCaseDT.Rows(0)("主題")) Then
-                        AttCaseDR("主題") = "無"
-                    Else
-                        AttCaseDR("主題") = AttCaseDT.Rows(0)("主題")
-                    End If
+                    ' No case row has this key, so there is no subject to take over.
+                    AttCaseDR("主題") = "無"
                     AttCaseDR("分類號啟用日期") = AttDocDV(0).Item("分類號啟用日期")
                     AttCaseDT.Rows.Add(AttCaseDR)
                     ' Counted for the 系統自動產生 line of GetResultInfo.
