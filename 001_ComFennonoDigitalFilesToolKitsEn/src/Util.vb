@@ -107,6 +107,7 @@ Public Class Util
             Dim sr As New StreamReader(fileName, True)
             sr.Peek()
             Dim encodingName As String = sr.CurrentEncoding.HeaderName
+            sr.Close()
             doc.Load(fileName)
             Select Case doc.DocumentElement.Name.ToUpper()
                 Case "電子封裝檔", "線上簽核"
@@ -197,7 +198,7 @@ Public Class Util
             mDoc.XmlResolver = Nothing
             mDoc.Load(fileName)
             Dim xmlNodeList As XmlNodeList
-            If mDoc.DocumentType.Name = "電子封裝檔" Then
+            If mDoc.DocumentType IsNot Nothing AndAlso mDoc.DocumentType.Name = "電子封裝檔" Then
                 xmlNodeList = mDoc.GetElementsByTagName("文件產生日期")
             Else
                 xmlNodeList = mDoc.GetElementsByTagName("文件產生日期")
@@ -364,25 +365,25 @@ Public Class Util
             If xmlNodeList.Count > 0 Then
                 GetFileNo = GetFileNo & "-" & xmlNodeList.Item(0).InnerText
             Else
-                GetFileNo = "-"
+                GetFileNo = GetFileNo & "-"
             End If
             xmlNodeList = mDoc.GetElementsByTagName("案次號")
             If xmlNodeList.Count > 0 Then
                 GetFileNo = GetFileNo & "-" & xmlNodeList.Item(0).InnerText
             Else
-                GetFileNo = "-"
+                GetFileNo = GetFileNo & "-"
             End If
             xmlNodeList = mDoc.GetElementsByTagName("卷次號")
             If xmlNodeList.Count > 0 Then
                 GetFileNo = GetFileNo & "-" & xmlNodeList.Item(0).InnerText
             Else
-                GetFileNo = "-"
+                GetFileNo = GetFileNo & "-"
             End If
             xmlNodeList = mDoc.GetElementsByTagName("目次號")
             If xmlNodeList.Count > 0 Then
                 GetFileNo = GetFileNo & "-" & xmlNodeList.Item(0).InnerText
             Else
-                GetFileNo = "-"
+                GetFileNo = GetFileNo & "-"
             End If
         Catch ex As Exception
             GetFileNo = ""
@@ -485,7 +486,11 @@ Public Class Util
     '驗簽署,將會傳入XmlNode對象,為簽署資訊節點,
     '必須為Signature型態的Node
     Public Function ValidSig(ByVal argNode As XmlNode) As Boolean
-        If argNode.ChildNodes.Count < 3 Then Return True
+        If argNode.ChildNodes.Count < 3 Then
+            arrNotPassItems.Add("簽核點簽章")
+            arrNotPassDescs.Add("驗章未通過")
+            Return False
+        End If
         Try
             '解析NODE
             Dim srcNode As XmlNode = GetSubNodeWithName(argNode, "SignedInfo")
@@ -636,10 +641,13 @@ Public Class Util
                         arr(1) = strMsgDesc
                         Return arr
                     End If
+                Else
+                    Return New String() {strUri, "封裝檔XML內容參照節點不存在或不唯一"}
                 End If
                 Return Nothing
             Catch ex As Exception
                 MsgBox("EnvelopeClass::ValidRef ex:" + ex.Message)
+                Return New String() {strUri, "封裝檔XML內容參照驗證發生錯誤:" + ex.Message}
             End Try
         End If
         Return Nothing
