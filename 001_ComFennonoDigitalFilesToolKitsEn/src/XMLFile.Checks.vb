@@ -231,7 +231,8 @@ Partial Public Class XMLFile
                     uuuuu = caseNodes(i).SelectSingleNode(".//年度號").InnerText
                     mmmm = caseNodes(i).SelectSingleNode(".//分類號").InnerText
                     ccc = caseNodes(i).SelectSingleNode(".//案次號").InnerText
-                    ddd = caseNodes(i).SelectSingleNode("//卷次號").InnerText
+                    ' The case's own 卷次號, else that of the 案卷 around it, else the document's first.
+                    ddd = If(If(caseNodes(i).SelectSingleNode(".//卷次號"), caseNodes(i).SelectSingleNode("ancestor::*[卷次號][1]/卷次號")), caseNodes(i).SelectSingleNode("//卷次號")).InnerText
                     eee = caseNodes(i).SelectSingleNode(".//目次號").InnerText
                     rrr = uuuuu & "=" & mmmm & "=" & ccc & "=" & ddd & "=" & eee
 
@@ -708,34 +709,38 @@ Partial Public Class XMLFile
                         s = _sp.getStream(fullPath)
                     End If
                     If s IsNot Nothing Then
-                        ' Without a namespace manager, this matches only a direct child named
-                        ' DigestValue in no namespace.
-                        Dim tn As XmlNode = p.SelectSingleNode("DigestValue")
-                        If tn Is Nothing Then
-                            _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.外部檔案雜湊值錯誤
-                            _雜湊錯誤外部檔案集合.Add("缺少DigestValue節點")
-                        Else
-                            Dim shaStr As String
-                            ' The digest length picks the algorithm. A 20-byte digest is 28
-                            ' Base64 characters, so anything longer is hashed with sha2CSP and
-                            ' anything up to 28 with sha1CSP.
-                            If tn.InnerText.Length > 28 Then
-                                shaStr = Convert.ToBase64String(sha2CSP.ComputeHash(s))
-                            Else
-                                shaStr = Convert.ToBase64String(sha1CSP.ComputeHash(s))
-                            End If
-                            s.Close()
-                            ' The comparison is exact and case-sensitive on the Base64 text.
-                            ' Surrounding whitespace in DigestValue makes it fail.
-                            If shaStr <> tn.InnerText Then
+                        Try
+                            ' Without a namespace manager, this matches only a direct child named
+                            ' DigestValue in no namespace.
+                            Dim tn As XmlNode = p.SelectSingleNode("DigestValue")
+                            If tn Is Nothing Then
                                 _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.外部檔案雜湊值錯誤
-                                _雜湊錯誤外部檔案集合.Add(Path.GetFileName(fullPath))
-                            End If
+                                _雜湊錯誤外部檔案集合.Add("缺少DigestValue節點")
+                            Else
+                                Dim shaStr As String
+                                ' The digest length picks the algorithm. A 20-byte digest is 28
+                                ' Base64 characters, so anything longer is hashed with sha2CSP and
+                                ' anything up to 28 with sha1CSP.
+                                If tn.InnerText.Length > 28 Then
+                                    shaStr = Convert.ToBase64String(sha2CSP.ComputeHash(s))
+                                Else
+                                    shaStr = Convert.ToBase64String(sha1CSP.ComputeHash(s))
+                                End If
+                                s.Close()
+                                ' The comparison is exact and case-sensitive on the Base64 text.
+                                ' Surrounding whitespace in DigestValue makes it fail.
+                                If shaStr <> tn.InnerText Then
+                                    _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.外部檔案雜湊值錯誤
+                                    _雜湊錯誤外部檔案集合.Add(Path.GetFileName(fullPath))
+                                End If
 
-                            If _sp.IsDecrypt Then
-                                _檔案解密集合.Add(Path.GetFileName(fullPath) & "檔案已解密")
+                                If _sp.IsDecrypt Then
+                                    _檔案解密集合.Add(Path.GetFileName(fullPath) & "檔案已解密")
+                                End If
                             End If
-                        End If
+                        Finally
+                                s.Close()
+                        End Try
                     Else
                         ' A Nothing stream counts as a hash error. For
                         ' EncryptedStreamProvider, the message names the serial number of the
