@@ -47,7 +47,7 @@ Partial Public Class XMLFile
                         Dim NodeList_LetterAttachmentType As XmlNodeList = _xmlDocument.SelectNodes("//電子來文/附件清單/附件/附件類型")
                         For Each xAttachmentType As XmlNode In NodeList_LetterAttachmentType
                             If xAttachmentType.InnerText.ToUpper = "DI" Then
-                                Dim soruceAttachmnnetFileID As String = xAttachmentType.ParentNode.SelectSingleNode("//電子檔格式附件").Attributes("原始檔序號").Value
+                                Dim soruceAttachmnnetFileID As String = xAttachmentType.ParentNode.SelectSingleNode(".//電子檔格式附件").Attributes("原始檔序號").Value
                                 FileList.Add(_xmlDocument.SelectSingleNode("//電子檔案資訊[@原始檔序號='" + soruceAttachmnnetFileID + "']/檔案名稱").InnerText)
                             End If
                         Next
@@ -59,7 +59,7 @@ Partial Public Class XMLFile
                     Dim NodeList_LetterAttachmentType As XmlNodeList = _xmlDocument.SelectNodes("//簽核文稿清單/文稿/附件清單/附件/附件類型")
                     For Each xAttachmentType As XmlNode In NodeList_LetterAttachmentType
                         If xAttachmentType.InnerText.ToUpper = "DI" Then
-                            Dim soruceAttachmnnetFileID As String = xAttachmentType.ParentNode.SelectSingleNode("//電子檔格式附件").Attributes("原始檔序號").Value
+                            Dim soruceAttachmnnetFileID As String = xAttachmentType.ParentNode.SelectSingleNode(".//電子檔格式附件").Attributes("原始檔序號").Value
                             FileList.Add(_xmlDocument.SelectSingleNode("//電子檔案資訊[@原始檔序號='" + soruceAttachmnnetFileID + "']/檔案名稱").InnerText)
                         End If
                     Next
