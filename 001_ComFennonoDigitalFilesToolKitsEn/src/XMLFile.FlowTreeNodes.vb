@@ -71,9 +71,9 @@ Partial Public Class XMLFile
 
             'step1.Nodes在產生文稿與簽核文件夾時是要判斷簽核點文稿文件夾的!!!!!
             Dim nl As XmlNodeList = sn.xmlNode.SelectNodes(".//文稿 | .//簽核文稿 | .//附件參照 | .//來文內容 | .//附件 | .//異動資訊 | .//電子來文 | .//紙本來文 | .//紙本來文/頁面  | .//子文簽核文件夾")
-            ' Comments are read from the first 異動資訊 of this sign point, and they are indexed by ii
+            ' Comments are read from each 異動資訊 as it is reached, and they are indexed by ii
             ' below.
-            Dim commentNoli As XmlNodeList = sn.xmlNode.SelectSingleNode(".//異動資訊").SelectNodes("簽核意見")
+            Dim commentNoli As XmlNodeList = Nothing
             Dim simpNoli As XmlNodeList = sn.xmlNode.SelectNodes(".//文稿")
             For j As Integer = 0 To nl.Count - 1
                 Select Case nl(j).Name
@@ -84,7 +84,8 @@ Partial Public Class XMLFile
                         ' belongs to commentNoli(ii).
                         al_atta.Clear()
 
-                        attaLen = nl(j).SelectNodes("簽核意見").Count
+                        commentNoli = nl(j).SelectNodes("簽核意見")
+                        attaLen = commentNoli.Count
                         If attaLen > 0 Then
                             For ii As Integer = 0 To attaLen - 1
 
@@ -222,9 +223,9 @@ Partial Public Class XMLFile
                         End If
                         ftn.Nodes.Add(cacheTN)
 
-                        ' Each 簽核文稿 needs a unique 文稿序號. Hashtable.Add throws on a repeated key,
-                        ' and nothing here catches it.
-                        fidCach.Add(nl(j).Attributes("文稿序號").Value, cacheTN)
+                        ' A repeated 文稿序號 maps to the latest node, so a 附件參照 goes under the
+                        ' 簽核文稿 of its own sign point.
+                        fidCach(nl(j).Attributes("文稿序號").Value) = cacheTN
                     Case "附件參照"
                         If nl(j).Attributes("文件夾識別碼") Is Nothing Then fid = "" Else fid = nl(j).Attributes("文件夾識別碼").Value
 
@@ -352,10 +353,10 @@ Partial Public Class XMLFile
                         Dim filename As String = ""
                         ' "//" searches the whole document, not only the selected sign point, for
                         ' the page's file entry.
-                        filename = sign.xmlNode.SelectSingleNode("//電子檔案資訊[@原始檔序號=""" & nl(j).Attributes("原始檔序號").Value & """]").SelectSingleNode("檔案名稱").InnerText
-                        Dim cacheTN As System.Windows.Forms.TreeNode = New PageTreeNode("", PathInFolder(filename))
-                        cacheTN.Text = "頁面"
                         Try
+                            filename = sign.xmlNode.SelectSingleNode("//電子檔案資訊[@原始檔序號=""" & nl(j).Attributes("原始檔序號").Value & """]").SelectSingleNode("檔案名稱").InnerText
+                            Dim cacheTN As System.Windows.Forms.TreeNode = New PageTreeNode("", PathInFolder(filename))
+                            cacheTN.Text = "頁面"
                             ' The union only selects 頁面 directly under 紙本來文, so ParentNode is
                             ' always a 紙本來文. It is found only when that element was cached above.
                             TryCast(fodCach(nl(j).ParentNode), System.Windows.Forms.TreeNode).Nodes.Add(cacheTN)
