@@ -10,10 +10,10 @@ Partial Public Class XMLFile
         '記錄簽核資訊
 
         Dim ht As New Hashtable
-        ' ht maps string keys to image nodes: 文稿序號 for 簽核文稿 and 來文內容, 文件夾識別碼 for 文稿. htDi maps
+        Dim htFid As New Hashtable
+        ' ht maps 文稿序號 to image nodes for 簽核文稿 and 來文內容, and htFid maps 文件夾識別碼 to image nodes for 文稿. htDi maps
         ' XmlNode references to DI and paper nodes, so pages and attachments find their tree
-        ' parent through ParentNode. Because both key kinds share ht, a 文稿 whose 文件夾識別碼 equals an
-        ' earlier 文稿序號 is treated as already listed.
+        ' parent through ParentNode.
         Dim htDi As New Hashtable
 
         Dim sn As SignNode = fdn.signNode
@@ -80,10 +80,8 @@ Partial Public Class XMLFile
             ' 電子來文 or 紙本來文 is always handled before the 頁面 and 附件 inside it. The parent lookups in
             ' htDi below depend on that order.
             xmlNodeList = n.xmlNode.SelectNodes(".//文稿 | .//簽核文稿 | .//附件參照 | .//來文內容 | .//附件 | .//異動資訊 | .//電子來文 | .//紙本來文 | .//紙本來文/頁面  | .//子文簽核文件夾")
-            ' This uses the first 異動資訊 of the point, while the count in the 異動資訊 case comes from
-            ' the element being processed. Both index the same opinions only when a point has
-            ' exactly one 異動資訊, and each point is expected to have one.
-            Dim 異動XmlNodeList As XmlNodeList = n.xmlNode.SelectSingleNode(".//異動資訊").SelectNodes("簽核意見")
+            ' Opinions are read from each 異動資訊 as it is reached.
+            Dim 異動XmlNodeList As XmlNodeList = Nothing
             Dim 文稿節點清單 As XmlNodeList = n.xmlNode.SelectNodes(".//文稿")
 
             For i As Integer = 0 To xmlNodeList.Count - 1
@@ -92,7 +90,8 @@ Partial Public Class XMLFile
                     Case "異動資訊"
                         異動意見URIList.Clear()
 
-                        count = xmlNodeList(i).SelectNodes("簽核意見").Count
+                        異動XmlNodeList = xmlNodeList(i).SelectNodes("簽核意見")
+                        count = 異動XmlNodeList.Count
                         If count > 0 Then
                             For incount As Integer = 0 To count - 1
                                 ' An opinion without a URI still gets a "null" entry, so
@@ -123,7 +122,6 @@ Partial Public Class XMLFile
                                 ' into each. A missing element makes its Try fail, which leaves
                                 ' the cell empty and drops that label from the text.
                                 rows = dt.NewRow()
-                                對應文稿檔案名稱_totol = ""
                                 Try
                                     rows("機關") = xmlNodeList(i).SelectSingleNode("簽核人員/機關/全銜").InnerText
                                     對應文稿檔案名稱_totol += "機關：" + rows("機關") + vbTab
@@ -185,7 +183,6 @@ Partial Public Class XMLFile
                             ' and file name.
                             rows = dt.NewRow()
                             顯示項目 = ""
-                            對應文稿檔案名稱_totol = ""
                             Try
 
                                 rows("機關") = xmlNodeList(i).SelectSingleNode("簽核人員/機關/全銜").InnerText
@@ -258,9 +255,9 @@ Partial Public Class XMLFile
                             dn.Text += "(資料錯誤，無法呈現)"
                         End If
                         fdn.DataNodes.Add(dn)
-                        ' This is outside any Try. A 文稿序號 already in ht, from this or an earlier
-                        ' point, makes Hashtable.Add throw out of the method.
-                        ht.Add(xmlNodeList(i).Attributes("文稿序號").Value, dn)
+                        ' A 文稿序號 already in ht, from this or an earlier point, is mapped to the
+                        ' latest node.
+                        ht(xmlNodeList(i).Attributes("文稿序號").Value) = dn
 
 
                     Case "附件參照"
@@ -392,10 +389,10 @@ Partial Public Class XMLFile
                         Dim StartFileNamePage As String = ""
                         ' Unlike the other lookups, "//" searches the whole document, so the first
                         ' matching 電子檔案資訊 in any point wins.
-                        StartFileNamePage = sn.xmlNode.SelectSingleNode("//電子檔案資訊[@原始檔序號=""" + xmlNodeList(i).Attributes("原始檔序號").Value + """]").SelectSingleNode("檔案名稱").InnerText
-                        dn = New PageDataNode("", filePath + "\" + StartFileNamePage, Me)
-                        dn.Text = "頁面"
                         Try
+                            StartFileNamePage = sn.xmlNode.SelectSingleNode("//電子檔案資訊[@原始檔序號=""" + xmlNodeList(i).Attributes("原始檔序號").Value + """]").SelectSingleNode("檔案名稱").InnerText
+                            dn = New PageDataNode("", filePath + "\" + StartFileNamePage, Me)
+                            dn.Text = "頁面"
                             TryCast(htDi(xmlNodeList(i).ParentNode), DataNode).DataNodes.Add(dn)
                         Catch ex As Exception
 
@@ -408,9 +405,9 @@ Partial Public Class XMLFile
                                 ' A non-numeric 文件夾識別碼 throws here, and the outer Catch skips this
                                 ' 文稿 entirely, including its DI node.
                                 Dim fid As Integer = CType(xmlNodeList(i).Attributes("文件夾識別碼").Value, Integer)
-                                ' A folder already in ht from an earlier point is not listed
+                                ' A folder already in htFid from an earlier point is not listed
                                 ' again.
-                                If ht(xmlNodeList(i).Attributes("文件夾識別碼").Value) Is Nothing Then
+                                If htFid(xmlNodeList(i).Attributes("文件夾識別碼").Value) Is Nothing Then
                                     If Not sn.xmlNode.SelectSingleNode(".//電子檔案資訊[@原始檔序號]") Is Nothing Then
                                         Dim m As Integer = 0
                                         ' When file info carries 原始檔序號, an image node is added
@@ -422,7 +419,7 @@ Partial Public Class XMLFile
                                                 dn.Text = "文稿"
                                                 fdn.DataNodes.Add(dn)
                                                 Try
-                                                    ht.Add(xmlNodeList(i).Attributes("文件夾識別碼").Value, dn)
+                                                    htFid.Add(xmlNodeList(i).Attributes("文件夾識別碼").Value, dn)
                                                 Catch ex As Exception
 
                                                 End Try
@@ -433,7 +430,7 @@ Partial Public Class XMLFile
                                         dn.Text = "文稿"
                                         fdn.DataNodes.Add(dn)
                                         Try
-                                            ht.Add(xmlNodeList(i).Attributes("文件夾識別碼").Value, dn)
+                                            htFid.Add(xmlNodeList(i).Attributes("文件夾識別碼").Value, dn)
                                         Catch ex As Exception
 
                                         End Try
