@@ -369,6 +369,9 @@ Partial Public Class XMLFile
                                     g_intermediate.DrawString(objText, fnt, bru, xM, yM)
 
                                 End If
+                                fnt.Dispose()
+                                bru.Dispose()
+                                If strFmt IsNot Nothing Then strFmt.Dispose()
 
                             Case "貼式文字意見"
 
@@ -438,6 +441,7 @@ Partial Public Class XMLFile
                                         ' drawn one by one onto the blank ARGB canvas.
                                         Dim inkBytes As Byte() = inkObj.Save(PersistenceFormat.Gif)
                                         ms.Write(inkBytes, 0, inkBytes.Length)
+                                        ms.Position = 0
 
                                         Dim inkImg As Bitmap = TryCast(Image.FromStream(ms), Bitmap)
                                         ms.Close()
