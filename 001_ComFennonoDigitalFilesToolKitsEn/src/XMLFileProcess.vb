@@ -327,15 +327,15 @@ Public Class XMLFileProcess
         Try
             SrcStr &= "<ROWSET>" & vbNewLine
             SrcStr &= "<案卷>" & vbNewLine
-            ' The opening tags are always written, but the closing 案卷 tag depends on
-            ' argCaseDr. Text is concatenated without XML escaping.
+            ' The 案卷 tags are always written, whether or not argCaseDr is set.
+            ' Text is concatenated without XML escaping.
             If Not argCaseDr Is Nothing Then
                 For Each TmpDc As DataColumn In argCaseCols
                     pb = CreateAtt4Tag(TmpDc.ColumnName, argCaseDr(TmpDc.ColumnName).ToString)
                     SrcStr += pb & IIf(pb.Length > 0, vbNewLine, "")
                 Next
-                SrcStr &= "</案卷>" & vbNewLine
             End If
+            SrcStr &= "</案卷>" & vbNewLine
             SrcStr &= "<案件>" & vbNewLine
 
             If Not argDocDr Is Nothing Then
@@ -422,7 +422,7 @@ Public Class XMLFileProcess
             "<!DOCTYPE ROWSET SYSTEM ""104_ermeta_utf8.dtd"" >" & vbNewLine
         Dim pb As String = ""
         Dim FileNumbers As String = ""
-        Dim xmlWriter As XmlTextWriter
+        Dim xmlWriter As XmlTextWriter = Nothing
         Try
             ' The writer escapes text and attributes, unlike the string builders. With
             ' Encoding.UTF8 the file starts with a byte order mark.
@@ -481,6 +481,8 @@ Public Class XMLFileProcess
         Catch ex As Exception
             StrErrorInfo = ex.Message
             Return False
+        Finally
+            If xmlWriter IsNot Nothing Then xmlWriter.Close()
         End Try
     End Function
 
@@ -591,6 +593,7 @@ Public Class XMLFileProcess
                 .Close()
             Catch ex As Exception
                 StrErrorInfo = ex.Message
+                .Close()
                 Return ""
             End Try
         End With
@@ -665,8 +668,8 @@ Public Class XMLFileProcess
                     pb = CreateAtt7Tag(TmpDc.ColumnName, argDr(TmpDc.ColumnName).ToString)
                     retStr += pb & IIf(pb.Length > 0, vbNewLine, "")
                 Next
-                retStr += "</" & argTypeName & ">" & vbNewLine
             End If
+            retStr += "</" & argTypeName & ">" & vbNewLine
         Catch ex As Exception
             StrErrorInfo = ex.Message
             Return ""
@@ -720,7 +723,7 @@ Public Class XMLFileProcess
             xmlText.WriteAttributeString("代碼", "2")
             xmlText.WriteEndElement()
             xmlText.WriteStartElement("函類別")
-            xmlText.WriteAttributeString("代碼", argCode1)
+            xmlText.WriteAttributeString("代碼", argCode2)
             xmlText.WriteEndElement()
             Return ""
         ElseIf (argCode2.Trim = "") Then
@@ -753,7 +756,7 @@ Public Class XMLFileProcess
     Private Function GetCategoryString(ByVal argCode1 As String, argCode2 As String) As String
 
         If argCode1.Trim = "" AndAlso argCode2.Trim <> "" Then
-            Return String.Format("<公文類別 代碼=""2""/><函類別 代碼=""{2}""/>", argCode1)
+            Return String.Format("<公文類別 代碼=""2""/><函類別 代碼=""{0}""/>", argCode2)
         ElseIf (argCode2.Trim = "") Then
             Return String.Format("<公文類別 代碼=""{0}""/>", argCode1)
         End If
