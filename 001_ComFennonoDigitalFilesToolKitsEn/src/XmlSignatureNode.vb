@@ -358,32 +358,35 @@ Public Class XmlSignatureReference
 
 				If targetStream IsNot Nothing Then
 					Dim digestvalue As String
-					Dim signMethod As XmlNode = xn.SelectSingleNode("DigestMethod")
-					If CType(signMethod.Attributes("Algorithm").Value, String).ToUpper = "HTTP://WWW.W3.ORG/2001/04/XMLENC#SHA256" Then
-						If xn.SelectSingleNode("DigestValue").InnerText.Length > 28 Then
-							digestvalue = Convert.ToBase64String(XmlSignatureNode._sha2.ComputeHash(targetStream))
-							_isSha1 = False
+					Try
+						Dim signMethod As XmlNode = xn.SelectSingleNode("DigestMethod")
+						If CType(signMethod.Attributes("Algorithm").Value, String).ToUpper = "HTTP://WWW.W3.ORG/2001/04/XMLENC#SHA256" Then
+							If xn.SelectSingleNode("DigestValue").InnerText.Length > 28 Then
+								digestvalue = Convert.ToBase64String(XmlSignatureNode._sha2.ComputeHash(targetStream))
+								_isSha1 = False
+							Else
+								_isValid = False
+								_isSha1 = True
+								_Message = String.Format("Reference URI : {0}  宣告與實際簽章值不符", xn.Attributes("URI").Value)
+								Exit Sub
+							End If
+						ElseIf CType(signMethod.Attributes("Algorithm").Value, String).ToUpper.EndsWith("SHA256") Then
+							If xn.SelectSingleNode("DigestValue").InnerText.Length > 28 Then
+								digestvalue = Convert.ToBase64String(XmlSignatureNode._sha2.ComputeHash(targetStream))
+								_isSha1 = False
+							Else
+								_isValid = False
+								_isSha1 = True
+								_Message = String.Format("Reference URI : {0}  宣告與實際簽章值不符", xn.Attributes("URI").Value)
+								Exit Sub
+							End If
 						Else
-							_isValid = False
+							digestvalue = Convert.ToBase64String(XmlSignatureNode._sha1.ComputeHash(targetStream))
 							_isSha1 = True
-							_Message = String.Format("Reference URI : {0}  宣告與實際簽章值不符", xn.Attributes("URI").Value)
-							Exit Sub
 						End If
-					ElseIf CType(signMethod.Attributes("Algorithm").Value, String).ToUpper.EndsWith("SHA256") Then
-						If xn.SelectSingleNode("DigestValue").InnerText.Length > 28 Then
-							digestvalue = Convert.ToBase64String(XmlSignatureNode._sha2.ComputeHash(targetStream))
-							_isSha1 = False
-						Else
-							_isValid = False
-							_isSha1 = True
-							_Message = String.Format("Reference URI : {0}  宣告與實際簽章值不符", xn.Attributes("URI").Value)
-							Exit Sub
-						End If
-					Else
-						digestvalue = Convert.ToBase64String(XmlSignatureNode._sha1.ComputeHash(targetStream))
-						_isSha1 = True
-					End If
-					targetStream.Close()
+					Finally
+						targetStream.Close()
+					End Try
 					_isValid = digestvalue.Equals(xn.SelectSingleNode("DigestValue").InnerText)
 					If _isValid Then
 						_Message = String.Format("Reference URI : {0}  雜湊值正確", xn.Attributes("URI").Value)
