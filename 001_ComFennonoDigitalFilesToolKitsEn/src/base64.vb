@@ -62,11 +62,12 @@ Public Class base64
         Dim bits As [Byte]() = System.Convert.FromBase64String(base64)
         Try
             ' FileMode.Create overwrites an existing file of the same name.
-            Dim ofile As New System.IO.FileStream(fileName, System.IO.FileMode.Create)
-            Dim oWriter As New System.IO.BinaryWriter(ofile)
-            oWriter.Write(bits)
-            oWriter.Close()
-            ofile.Close()
+            Using ofile As New System.IO.FileStream(fileName, System.IO.FileMode.Create)
+                Dim oWriter As New System.IO.BinaryWriter(ofile)
+                oWriter.Write(bits)
+                oWriter.Close()
+                ofile.Close()
+            End Using
             Return True
         Catch ex As Exception
             Throw New Exception("Error in base64Decode" & ex.Message)
@@ -81,26 +82,27 @@ Public Class base64
     ''' <remarks></remarks>
     Public Shared Function FileToBase64(ByVal fileName As String) As String
         Try
-            Dim ifile As New FileStream(fileName, FileMode.Open, FileAccess.Read) ''取得檔案的路徑
-            Dim iReader As New BinaryReader(ifile)
-            ' A file longer than Integer.MaxValue bytes makes CInt overflow, and the error
-            ' surfaces as the wrapped exception below.
-            Dim bits() As [Byte] = iReader.ReadBytes(CInt(ifile.Length))
-            ifile.Close()
-            iReader.Close()
-            ' Base64 needs 4 characters for every started 3-byte group. Rounding 4/3 of the length
-            ' and then padding to a multiple of 4 gives exactly that: 10 bytes gives 13.33, then
-            ' 13, then 16 characters; 3 bytes gives 4.
-            Dim encodeLen As Long = CLng(4 / 3 * bits.Length)
-            ''要用到字元的數量
-            If encodeLen Mod 4 <> 0 Then
-                encodeLen += 4 - encodeLen Mod 4
-            End If
-            Dim charsCode As Char() = New [Char](CInt(encodeLen - 1)) {}
-            '    'UTF8到BASE64
-            System.Convert.ToBase64CharArray(bits, 0, bits.Length, charsCode, 0)
-            Dim result As String = New [String](charsCode)
-            Return result
+            Using ifile As New FileStream(fileName, FileMode.Open, FileAccess.Read) ''取得檔案的路徑
+                Dim iReader As New BinaryReader(ifile)
+                ' A file longer than Integer.MaxValue bytes makes CInt overflow, and the error
+                ' surfaces as the wrapped exception below.
+                Dim bits() As [Byte] = iReader.ReadBytes(CInt(ifile.Length))
+                ifile.Close()
+                iReader.Close()
+                ' Base64 needs 4 characters for every started 3-byte group. Rounding 4/3 of the length
+                ' and then padding to a multiple of 4 gives exactly that: 10 bytes gives 13.33, then
+                ' 13, then 16 characters; 3 bytes gives 4.
+                Dim encodeLen As Long = CLng(4 / 3 * bits.Length)
+                ''要用到字元的數量
+                If encodeLen Mod 4 <> 0 Then
+                    encodeLen += 4 - encodeLen Mod 4
+                End If
+                Dim charsCode As Char() = New [Char](CInt(encodeLen - 1)) {}
+                '    'UTF8到BASE64
+                System.Convert.ToBase64CharArray(bits, 0, bits.Length, charsCode, 0)
+                Dim result As String = New [String](charsCode)
+                Return result
+            End Using
         Catch ex As Exception
             Throw New Exception("Error in base64Encode" & ex.Message)
         End Try
