@@ -67,14 +67,14 @@ Public Class BatchChangeCatNo
 
         Next
 
-        ' The catalogue is written here, before the table is loaded, so an exit further down
-        ' leaves this file already saved.
-        XmlDoc.Save(txtCatAtt7SavePath.Text)
-
-
         Dim XmlDoc1 As New XmlDocument
         XmlDoc1.XmlResolver = myResolver
-        XmlDoc1.Load(txtCatAtt8SourcePath.Text)
+        Try
+            XmlDoc1.Load(txtCatAtt8SourcePath.Text)
+        Catch ex As Exception
+            MessageBox.Show("來源分類表無法讀取：" + ex.Message)
+            Exit Sub
+        End Try
 
         Dim Node1 As XmlNodeList = XmlDoc1.SelectNodes("//分類號")
         If Node1.Count = 0 Then
@@ -95,6 +95,8 @@ Public Class BatchChangeCatNo
 
         Next
 
+        ' The catalogue is written only after the table has loaded and been changed.
+        XmlDoc.Save(txtCatAtt7SavePath.Text)
         XmlDoc1.Save(txtCatAtt8SavePath.Text)
 
         MessageBox.Show("批次加入分類號完成")
