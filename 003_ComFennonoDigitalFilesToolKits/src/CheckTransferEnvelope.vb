@@ -117,6 +117,7 @@ Public Class CheckTransferEnvelope
         Dim i As Integer
         For i = 0 To subDir.Length - 1
             countFiles1(subDir(i).FullName)
+            If _break Then Exit Sub
         Next
 
         Dim fi() As FileInfo = dir.GetFiles("*.xml")
@@ -130,7 +131,6 @@ Public Class CheckTransferEnvelope
                 pBarEnve.PerformStep()
             End If
             If _break = True Then
-                Reset()
                 Exit For
             End If
         Next
