@@ -143,15 +143,18 @@ Public Class EnvelopeClass
         ' thrown.
         AddHandler vr.ValidationEventHandler, AddressOf ValidationHandler
 
-        Do While vr.Read
-            '該accept空白，但在validation中會判定不合法的部分例外處理
-            '<項目不可以含有文字或空白字元。內容模型為空白。>  -- 原本不允許String卻有換行字元
-            '不寫在此
-        Loop
-        ' Both readers must be closed before the delete, or the temp file is still open.
-        vr.Close()
-        tr.Close()
-        IO.File.Delete(strTempDoc)
+        Try
+            Do While vr.Read
+                '該accept空白，但在validation中會判定不合法的部分例外處理
+                '<項目不可以含有文字或空白字元。內容模型為空白。>  -- 原本不允許String卻有換行字元
+                '不寫在此
+            Loop
+        Finally
+            ' Both readers must be closed before the delete, or the temp file is still open.
+            vr.Close()
+            tr.Close()
+            IO.File.Delete(strTempDoc)
+        End Try
         ' 決定要檢驗哪一些節點是否有數位簽章
         If Me.GetEnveFileType = Entity.EnumModule.EnumEnveFileType.EnveElecFile Then
             Dim nodeListObject As Xml.XmlNodeList = m_EnveDoc.GetElementsByTagName("簽核點定義")
@@ -176,10 +179,6 @@ Public Class EnvelopeClass
                 ElseIf (m_Util.GetSubNodeWithName(signNode, "SignatureValue") Is Nothing) Then
                     arrNotPassItems.Add("簽章資訊不足")
                     arrNotPassDescs.Add("Signature節點下未有SignatureValue")
-                End If
-                If signNode Is Nothing Then
-                    arrNotPassItems.Add("簽章資訊不足")
-                    arrNotPassDescs.Add("Signature節點不存在")
                 End If
 
             Next
