@@ -97,10 +97,10 @@ Friend Class ErrMsgGenClass
         ' An empty table gives "". The first item is written without a leading comma, which is
         ' why the loop starts at 1.
         If ErrMsgArr.GetLength(0) > 0 Then
-            sErrMsg = """" & ErrMsgArr(0, 2) & """"
+            sErrMsg = """" & ErrMsgArr(0, 2).Replace(vbLf, "\n") & """"
         End If
         For iMsg As Integer = 1 To ErrMsgArr.GetLength(0) - 1
-            sErrMsg += ",""" & ErrMsgArr(iMsg, 2) & """"
+            sErrMsg += ",""" & ErrMsgArr(iMsg, 2).Replace(vbLf, "\n") & """"
         Next
         Return sErrMsg
     End Function
