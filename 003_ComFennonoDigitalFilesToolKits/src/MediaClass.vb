@@ -89,17 +89,20 @@ Public Class MediaClass
 
         Dim xtrSig As New XmlTextReader(strCopyFileName)
         Dim xrSigVal As New XmlValidatingReader(xtrSig)
+        Try
 
-        xrSigVal.ValidationType = ValidationType.DTD
-        AddHandler xrSigVal.ValidationEventHandler, AddressOf Me.ValidationHandler
-        ' Reading to the end drives validation. Validity problems arrive through
-        ' ValidationHandler instead of being thrown.
-        Do While (xrSigVal.Read())
-        Loop
-        xrSigVal.Close()
-        xtrSig.Close()
-        ' Runs only if nothing above threw. After an exception the copy remains in LogPath.
-        File.Delete(strCopyFileName)
+            xrSigVal.ValidationType = ValidationType.DTD
+            AddHandler xrSigVal.ValidationEventHandler, AddressOf Me.ValidationHandler
+            ' Reading to the end drives validation. Validity problems arrive through
+            ' ValidationHandler instead of being thrown.
+            Do While (xrSigVal.Read())
+            Loop
+        Finally
+            xrSigVal.Close()
+            xtrSig.Close()
+            ' Runs even if reading threw, so the copy does not remain in LogPath.
+            File.Delete(strCopyFileName)
+        End Try
         If arrNotPassItems.Count = 0 Then
             Return True
         Else
@@ -173,7 +176,7 @@ Public Class MediaClass
 
         Try
             arrNotPassItems.Clear()
-            arrNotPassItems.Clear()
+            arrNotPassDescs.Clear()
             If Not IsValidSchema() Then
                 Return False
             End If
