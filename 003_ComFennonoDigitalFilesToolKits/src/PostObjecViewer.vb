@@ -21,17 +21,19 @@ Public Class PostObjecViewer
                 If System.IO.Path.GetExtension(os.imageFile).ToUpper.Equals(".ISF") Then
                     Dim s As System.IO.Stream = os.getStream
                     Dim i As Ink = New Ink
-                    Dim b(CInt(s.Length - 1)) As Byte
-                    s.Read(b, 0, CInt(s.Length))
-                    i.Load(b)
-                    s.Close()
+                    Try
+                        Dim b(CInt(s.Length - 1)) As Byte
+                        s.Read(b, 0, CInt(s.Length))
+                        i.Load(b)
+                    Finally
+                        s.Close()
+                    End Try
                     Dim ms As MemoryStream = New MemoryStream
                     ' Renders the ink strokes to GIF bytes so they can be loaded as a bitmap.
                     Dim bts() As Byte = i.Save(PersistenceFormat.Gif)
                     ms.Write(bts, 0, bts.Length)
+                    ms.Position = 0
                     Dim bmpx As Bitmap = TryCast(System.Drawing.Bitmap.FromStream(ms), Bitmap)
-                    ms.Close()
-                    ms.Dispose()
                     ' Copying onto a new 32bpp ARGB bitmap frees it from the memory stream. A
                     ' bitmap loaded from a stream needs that stream kept open.
                     BMP = New Bitmap(bmpx.Width, bmpx.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
@@ -39,6 +41,8 @@ Public Class PostObjecViewer
                     g.DrawImage(bmpx, 0, 0)
                     bmpx.Dispose()
                     g.Dispose()
+                    ms.Close()
+                    ms.Dispose()
                 Else
                     BMP = TryCast(System.Drawing.Bitmap.FromFile(os.imageFile.Replace("\"c, System.IO.Path.DirectorySeparatorChar)), Bitmap)
                     ' White pixels become transparent so the viewer's LightGray background shows
