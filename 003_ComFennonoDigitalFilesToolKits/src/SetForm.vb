@@ -26,7 +26,7 @@ Public Class SetForm
     Private Sub btSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btSave.Click
         ' Clicking the button takes focus from txContent first, so its Leave handler has already
         ' copied the current text into doc.
-        doc.Save(Application.StartupPath & "\ddlSet.xml")
+        If doc.DocumentElement IsNot Nothing Then doc.Save(Application.StartupPath & "\ddlSet.xml")
         Me.Close()
     End Sub
 
