@@ -82,16 +82,19 @@ Public Class TransferClass
         Dim xtrSig As New XmlTextReader(FileScrPath)
         Dim xrSigVal As New XmlValidatingReader(xtrSig)
 
-        xrSigVal.ValidationType = ValidationType.DTD
-        AddHandler xrSigVal.ValidationEventHandler, AddressOf Me.ValidationHandler
-        ' Validity problems are reported through ValidationHandler, not thrown.
-        Do While (xrSigVal.Read())
-        Loop
-        xrSigVal.Close()
-        xtrSig.Close()
-        ' Runs only if nothing above threw. After an exception the copy stays beside the
-        ' source.
-        System.IO.File.Delete(FileScrPath)
+        Try
+            xrSigVal.ValidationType = ValidationType.DTD
+            AddHandler xrSigVal.ValidationEventHandler, AddressOf Me.ValidationHandler
+            ' Validity problems are reported through ValidationHandler, not thrown.
+            Do While (xrSigVal.Read())
+            Loop
+        Finally
+            xrSigVal.Close()
+            xtrSig.Close()
+            ' Runs whether or not reading threw, so the copy does not stay beside the
+            ' source.
+            System.IO.File.Delete(FileScrPath)
+        End Try
 
         If arrNotPassItems.Count = 0 Then
             Return True
@@ -152,7 +155,7 @@ Public Class TransferClass
 
         Try
             arrNotPassItems.Clear()
-            arrNotPassItems.Clear()
+            arrNotPassDescs.Clear()
             If Not IsValidSchema() Then
                 Return False
             End If
