@@ -93,17 +93,18 @@ Public Class VerifyEnveLib
         End If
 
         If xmlFile.DI錯誤集合.Count > 0 Then
-            ' Adds one category per document, then one message per schema error and per other
-            ' error that document holds.
+            ' Adds one category and one message per schema error and per other
+            ' error that each document holds.
             For Each kvp As KeyValuePair(Of String, DIChecker.DICheckResult) In xmlFile.DI錯誤集合
-                NotPassList.Add("文書本文檔錯誤")
                 If kvp.Value.SchemaErrs.Count > 0 Then
                     For i As Integer = 0 To kvp.Value.SchemaErrs.Count - 1
+                        NotPassList.Add("文書本文檔錯誤")
                         NotPassListMsg.Add(kvp.Value.SchemaErrs(i).Message)
                     Next
                 End If
                 If kvp.Value.Errs.Count > 0 Then
                     For i As Integer = 0 To kvp.Value.Errs.Count - 1
+                        NotPassList.Add("文書本文檔錯誤")
                         NotPassListMsg.Add(kvp.Value.Errs(i))
                     Next
                 End If
