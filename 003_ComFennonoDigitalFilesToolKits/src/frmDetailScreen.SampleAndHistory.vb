@@ -53,8 +53,7 @@ Partial Public Class frmDetailScreen
             textItem1 = IIf(textItem.Length = 0, "", textItem)
         End If
 
-        ' Sorting by DocNo fixes the row order that both the random indices and the year grouping
-        ' depend on.
+        ' Sorting by DocNo fixes the row order that the random indices depend on.
         Me.EnvelopeDT.DefaultView.RowFilter = textItem1
         Me.EnvelopeDT.DefaultView.Sort = "DocNo"
 
@@ -100,6 +99,7 @@ Partial Public Class frmDetailScreen
             End If
         Else
             Dim ALL As ArrayList = New ArrayList
+            Me.EnvelopeDT.DefaultView.Sort = "CreateYear, DocNo"
 
             Dim ck1 As String
             Dim ck2 As String
@@ -115,16 +115,15 @@ Partial Public Class frmDetailScreen
 
             ck2 = ""
             ck3 = ""
-            ' Groups are runs of consecutive rows with the same CreateYear in DocNo order. A year
-            ' whose rows are not adjacent in that order forms more than one group, and each group
-            ' is sampled on its own.
+            ' Groups are runs of consecutive rows with the same CreateYear in the view sorted by
+            ' CreateYear, then DocNo, so each year forms one group.
             For i As Integer = 0 To Me.EnvelopeDT.DefaultView.Count - 1
                 ck2 = EnvelopeDT.DefaultView.Item(i)("CreateYear")
                 If ck2 = ck1 Then
                     If ck3 = "" Then
                         ck3 = ck3 + EnvelopeDT.DefaultView.Item(i)("FilePath")
                     Else
-                        ck3 = ck3 + ("," + EnvelopeDT.DefaultView.Item(i)("FilePath"))
+                        ck3 = ck3 + ("|" + EnvelopeDT.DefaultView.Item(i)("FilePath"))
                     End If
                 Else
                     ALL.Add(ck3)
@@ -147,7 +146,7 @@ Partial Public Class frmDetailScreen
                     End If
                 ElseIf rbRtype22.Checked Then
                     'All 新增百分比
-                    Dim amount1 As Double = Double.Parse(ALL(groupIdx).ToString.Split(",").Length.ToString)
+                    Dim amount1 As Double = Double.Parse(ALL(groupIdx).ToString.Split("|").Length.ToString)
                     If txPercent1.Text.Trim <> "" Then
 
 
@@ -157,16 +156,16 @@ Partial Public Class frmDetailScreen
                 '抽樣數量
                 '-------------------------------------------------------------------------------------------------
                 '產生電子檔案名稱清單(SampleList.txt)
-                If Amount > 0 AndAlso Amount < ALL(groupIdx).ToString.Split(",").Length Then
-                    Dim RandomList() As Integer = GetRandom(ALL(groupIdx).ToString.Split(",").Length, Amount)
+                If Amount > 0 AndAlso Amount < ALL(groupIdx).ToString.Split("|").Length Then
+                    Dim RandomList() As Integer = GetRandom(ALL(groupIdx).ToString.Split("|").Length, Amount)
 
                     For i As Integer = 0 To Amount - 1
-                        s.Add(ALL(groupIdx).ToString.Split(",")(RandomList(i)).ToString)
+                        s.Add(ALL(groupIdx).ToString.Split("|")(RandomList(i)).ToString)
                     Next
 
                 Else
-                    For i As Integer = 0 To ALL(groupIdx).ToString.Split(",").Length - 1
-                        s.Add(ALL(groupIdx).ToString.Split(",")(i).ToString)
+                    For i As Integer = 0 To ALL(groupIdx).ToString.Split("|").Length - 1
+                        s.Add(ALL(groupIdx).ToString.Split("|")(i).ToString)
                     Next
 
                 End If
@@ -444,7 +443,7 @@ Partial Public Class frmDetailScreen
         Dim pathinfo As New System.IO.DirectoryInfo(path)
         Dim directories As System.IO.DirectoryInfo() = pathinfo.GetDirectories()
         For i As Integer = 0 To directories.Length - 1
-            envelope = checkEnvelopeDirectory(directories(i).FullName)
+            envelope = checkEnvelopeDirectory(directories(i).FullName) Or envelope
             If _break Then
                 Exit For
             End If
