@@ -48,13 +48,14 @@ Partial Public Class frmDetailScreen
                     maxString = currString
                 End If
             Catch
-                maxString = ""
+                currString = ""
             End Try
         Next
         'Calculate the width for the DataGrid                
         ColWidthDataGrid = g.MeasureString(maxString, oDataGrid.Font).ToSize.Width + nColumnPadding
         'Calculate the width for the Column Header
         ColWidthColHdr = g.MeasureString(argColName, oDataGrid.HeaderFont).ToSize.Width + nColumnPadding
+        g.Dispose()
 
         'If Column Header String Width is longer than the
         'column cell string width, readjust accordingly
@@ -140,8 +141,8 @@ Partial Public Class frmDetailScreen
         If dt Is Nothing Then Exit Sub
         ' CurrentRowIndex is -1 when no row is selected. It is also range-checked because the grid
         ' index may not match the table.
-        If dg1.CurrentRowIndex < 0 OrElse dg1.CurrentRowIndex >= dt.Rows.Count Then Exit Sub
-        dt.Rows.RemoveAt(dg1.CurrentRowIndex)
+        If dg1.CurrentRowIndex < 0 OrElse dg1.CurrentRowIndex >= dt.DefaultView.Count Then Exit Sub
+        dt.Rows.Remove(dt.DefaultView(dg1.CurrentRowIndex).Row)
 
         '重新編號
         For i = 0 To dt.Rows.Count - 1
@@ -337,7 +338,7 @@ Partial Public Class frmDetailScreen
             _break = False
         Catch ex As Exception
             MsgBox(ex.Message)
-            VerifyDocValidation = True
+            VerifyDocValidation = False
         End Try
     End Function
     ''' <summary>
