@@ -341,8 +341,7 @@ Partial Public Class frmDetailScreen
         End If
 
 
-        ' Sorting by DocNo fixes the row order, which the random indexes and the per-year runs
-        ' rely on.
+        ' Sorting by DocNo fixes the row order, which the random indexes rely on.
         EnvelopeDT.DefaultView.RowFilter = f1
         EnvelopeDT.DefaultView.Sort = "DocNo"
         If EnvelopeDT.DefaultView.Count = 0 Then
@@ -391,9 +390,9 @@ Partial Public Class frmDetailScreen
             Dim YearArr As New ArrayList
 
             Dim LastYear As String = ""
-            ' Years are grouped as runs of consecutive rows with equal CreateYear in the
-            ' DocNo-sorted view. A year whose rows are split by another year's rows forms separate
-            ' groups, and each group is sampled on its own.
+            ' Years are grouped as runs of consecutive rows with equal CreateYear in the view
+            ' sorted by CreateYear, then DocNo, so each year forms one group.
+            EnvelopeDT.DefaultView.Sort = "CreateYear, DocNo"
             LastYear = EnvelopeDT.DefaultView.Item(0)("CreateYear")
             Dim CurrYear As String = ""
             Dim UserStr As String = ""
@@ -401,11 +400,11 @@ Partial Public Class frmDetailScreen
                 CurrYear = EnvelopeDT.DefaultView.Item(s)("CreateYear")
                 If CurrYear = LastYear Then
                     If UserStr = "" Then
-                        ' Paths in a group are joined with commas and split again later, so a
-                        ' FilePath containing a comma would turn into two bogus entries.
+                        ' Paths in a group are joined with "|", which a Windows path cannot
+                        ' contain, and split again later.
                         UserStr += EnvelopeDT.DefaultView.Item(s)("FilePath")
                     Else
-                        UserStr += "," + EnvelopeDT.DefaultView.Item(s)("FilePath")
+                        UserStr += "|" + EnvelopeDT.DefaultView.Item(s)("FilePath")
                     End If
                 Else
                     YearArr.Add(UserStr)
@@ -428,22 +427,22 @@ Partial Public Class frmDetailScreen
                     End If
                 ElseIf rbRtype22.Checked Then
                     '百分比
-                    Dim Cnts As Double = Double.Parse(YearArr(k).ToString.Split(","c).Length.ToString)
+                    Dim Cnts As Double = Double.Parse(YearArr(k).ToString.Split("|"c).Length.ToString)
                     If txPercent1.Text.Trim <> "" Then
                         Dim Rates As Double = Double.Parse(txPercent1.Text.Trim)
                         quota = Integer.Parse(Math.Ceiling(Cnts * Rates / 100).ToString)
                     End If
                 End If
 
-                If quota <= 0 OrElse quota >= YearArr(k).ToString.Split(","c).Length Then
-                    For s = 0 To YearArr(k).ToString.Split(","c).Length - 1
-                        ss.Add(YearArr(k).ToString.Split(","c)(s).ToString)
+                If quota <= 0 OrElse quota >= YearArr(k).ToString.Split("|"c).Length Then
+                    For s = 0 To YearArr(k).ToString.Split("|"c).Length - 1
+                        ss.Add(YearArr(k).ToString.Split("|"c)(s).ToString)
                     Next
                 Else
-                    Dim RndNum() As Integer = GetRandom(YearArr(k).ToString.Split(","c).Length, quota)
+                    Dim RndNum() As Integer = GetRandom(YearArr(k).ToString.Split("|"c).Length, quota)
 
                     For s = 0 To quota - 1
-                        ss.Add(YearArr(k).ToString.Split(","c)(RndNum(s)).ToString)
+                        ss.Add(YearArr(k).ToString.Split("|"c)(RndNum(s)).ToString)
                     Next
                 End If
 
@@ -456,9 +455,9 @@ Partial Public Class frmDetailScreen
         SamplingDT.TableName = "Sample"
 
         For s = 0 To ss.Count - 1
-            ' The path is put inside single quotes in a filter expression, so a path containing a
-            ' single quote would break the filter.
-            EnvelopeDT.DefaultView.RowFilter = "FilePath = '" & ss(s) & "'"
+            ' The path is put inside single quotes in a filter expression, so any single quote in
+            ' it is doubled.
+            EnvelopeDT.DefaultView.RowFilter = "FilePath = '" & ss(s).ToString.Replace("'", "''") & "'"
             If EnvelopeDT.DefaultView.Count > 0 Then
                 dr = SamplingDT.NewRow
                 ' An empty DocNo is replaced by the package's file name so the grid column is
@@ -551,18 +550,18 @@ Partial Public Class frmDetailScreen
         pnlSubMenu3_4Content.Visible = False
         PictureBox1.Image = My.Resources.banner_01
         Menu1_Init()
-        ' The grid's current row index is used as an index into SamplingDT.Rows. With an empty
-        ' sample it is -1 and this line throws.
-        txtCheckXMLPath.Text = SamplingDT.Rows(dgSample.CurrentRowIndex)("FilePath")
+        ' The grid's current row index is an index into SamplingDT's default view, which a header
+        ' click sorts. With an empty sample it is -1 and this line throws.
+        txtCheckXMLPath.Text = SamplingDT.DefaultView(dgSample.CurrentRowIndex)("FilePath")
         checkFile(txtCheckXMLPath.Text)
     End Sub
 
     Private Function btCreateReportProc(ByVal outPath As String) As Boolean
 
         Dim boolGetHtml_ = True
-        ' Leading and trailing backslashes are trimmed from the output path. The result of
+        ' Trailing backslashes are trimmed from the output path. The result of
         ' GetHtmlDate replaces the initial True.
-        boolGetHtml_ = GetHtmlDate(outPath.Trim("\"c))
+        boolGetHtml_ = GetHtmlDate(outPath.TrimEnd("\"c))
         Return boolGetHtml_
 
     End Function
