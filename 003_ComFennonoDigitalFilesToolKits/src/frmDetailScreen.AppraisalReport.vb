@@ -257,9 +257,11 @@ Partial Public Class frmDetailScreen
                     Next
                     arrAttError.Clear()
                 Next
+                spanTable.RemoveChild(spanTR)
             Else
                 ' arrDocs, arrFiles, arrItems, arrDescs and arrFileNos are read with the same
                 ' index and must have the same length.
+                Dim insertError As String = ""
                 For i As Integer = 0 To arrDocs.Count - 1
                     Dim spanTRClone As Xml.XmlNode = spanTR.CloneNode(True)
                     Dim strSQL As String = "Insert Into CheckResult (PlanNo) Values('{0}')"
@@ -327,10 +329,13 @@ Partial Public Class frmDetailScreen
                             CommonDB.ExecuteModifyQuery(String.Format("Insert Into CheckResult (PlanNo,Num,DocNo,FileNo,CheckItem,ErrorDesc,FilePath)" & _
                                      "Values('{0}','{1}','{2}','{3}','{4}','{5}','{6}')", txPlanNo.Text.Replace("'", "''"), dataR("NUM"), dataR("DOC_NO").ToString.Replace("'", "''"), dataR("FILE_NO").ToString.Replace("'", "''"), dataR("CHECK_ITEM").ToString.Replace("'", "''"), dataR("ERROR_DESC"), Convert.ToString(arrFiles(i)).Replace("'", "''")))
                         Catch ex As Exception
+                            insertError = ex.Message
                         End Try
                     End If
                 Next
-                ' The template row is removed only on this path.
+                ' A failed insert is told once, after all rows are added.
+                If insertError <> "" Then ShowErrMsg("寫入檢核結果時發生異常-" & insertError)
+                ' The template row is removed on both paths.
                 spanTable.RemoveChild(spanTR)
             End If
             m_Ds.Tables.Add(dataT)
@@ -414,6 +419,7 @@ Partial Public Class frmDetailScreen
                 dataR("SAM_NUM") = SamplingDT.DefaultView.Table.Select("EnveFileType='" & IIf(dataR("SIGN_TYPE") = "電子檔案", "EnveElecFile", "EnveElecPhoto") & _
                         "' and EnveFormatType='" & IIf(dataR("ENVE_FORMAT") = "電子檔案格式", "EnveElecFile", "EnveElecPhoto") & "' and EnveVer='" & strVer & "'").Count()
                 spanTRClone.SelectSingleNode(".//SPAN[@itemprop='抽樣數']").InnerText = dataR("SAM_NUM")
+                nCNT = 0
                 Dim strErrorInfo As String
                 For j As Integer = 0 To SamplingDT.DefaultView.Count - 1
                     Try
@@ -499,14 +505,13 @@ Partial Public Class frmDetailScreen
                 End Try
 
                 If strErrorInfo <> "" Then
-                    customRecord += "<p>公文文號(檔名):" & SamplingDT.Rows(i).Item("DocNo") & "--->異常</p>" & Chr(13) & Chr(10)
+                    customRecord += "<p>公文文號(檔名):" & System.Security.SecurityElement.Escape(SamplingDT.Rows(i).Item("DocNo").ToString) & "--->異常</p>" & Chr(13) & Chr(10)
                 Else
-                    customRecord += "<p>公文文號(檔名):" & SamplingDT.Rows(i).Item("DocNo") & "--->正常</p>" & Chr(13) & Chr(10)
+                    customRecord += "<p>公文文號(檔名):" & System.Security.SecurityElement.Escape(SamplingDT.Rows(i).Item("DocNo").ToString) & "--->正常</p>" & Chr(13) & Chr(10)
                 End If
             Next
 
-            ' DocNo is inserted as markup through InnerXml, so it must not contain XML special
-            ' characters. Otherwise parsing throws and the whole report is abandoned.
+            ' DocNo is escaped above, and the list is inserted as markup through InnerXml.
             myAttachNode.SelectSingleNode(".//SPAN[@itemprop='文號抽樣清單']").InnerXml = customRecord
 
             '===============================================================================================(技術鑑定報告附件5:檔案數量分布圖)
@@ -694,15 +699,15 @@ Partial Public Class frmDetailScreen
             myTable.SetAttribute("CELLPADDING", "2")
             myTable.SetAttribute("CELLSPACING", "0")
 
-            For i As Integer = 0 To dataT.Rows.Count   '以資料集筆數為回圈數
+            For i As Integer = 0 To dataT.Rows.Count - 1   '以資料集筆數為回圈數
                 Dim myTR As Xml.XmlElement = myXMLT.CreateElement("TR")
 
                 Try
                     If i <> 0 Then
                         If dataT.Rows(i)("PAGE").ToString <> dataT.Rows(i - 1)("PAGE").ToString Then
-                            mySec.AppendChild(myTable)
+                            myNode2.AppendChild(myTable)
                             myP = myXMLT.CreateElement("p")
-                            mySec.AppendChild(myP)
+                            myNode2.AppendChild(myP)
                             myTable = myXMLT.CreateElement("TABLE")
                             myTable.SetAttribute("WIDTH", "643")
                             myTable.SetAttribute("CELLPADDING", "2")
@@ -1018,6 +1023,7 @@ Partial Public Class frmDetailScreen
                 If strDocNo = "" Then
                     Dim FileSystem As IO.FileInfo = New IO.FileInfo(strFilePath)
                     strDocNo = FileSystem.Name
+                    mySectionListClone.SelectSingleNode(".//SPAN[@itemprop='文號']").InnerText = strDocNo
                 End If
 
                 '==='抓取FileInfoList中含此文號的所有檔案資訊
