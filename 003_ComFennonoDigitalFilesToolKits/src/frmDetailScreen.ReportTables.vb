@@ -66,13 +66,13 @@ Partial Public Class frmDetailScreen
 
                 Case "Att5"
                     For I As Integer = 0 To rowCnt - 1
-                        ' These assignments convert straight to String, so DBNull in KeepYear,
-                        ' DestYear, Type or Version fails here; Att6 uses ToString instead. CNT
+                        ' These assignments use ToString as Att6 does, so DBNull in KeepYear,
+                        ' DestYear, Type or Version becomes an empty string. CNT
                         ' must convert to Integer.
-                        DestYear = MainTable.Rows(I)("KeepYear")
-                        str2 = MainTable.Rows(I)("DestYear")
-                        filetype = MainTable.Rows(I)("Type")
-                        ver = MainTable.Rows(I)("Version")
+                        DestYear = MainTable.Rows(I)("KeepYear").ToString
+                        str2 = MainTable.Rows(I)("DestYear").ToString
+                        filetype = MainTable.Rows(I)("Type").ToString
+                        ver = MainTable.Rows(I)("Version").ToString
                         '統計數位化檔案格式
                         If filetype <> "" Then
                             If DestYear = "99" Then
@@ -445,9 +445,9 @@ Partial Public Class frmDetailScreen
         ' "其他" is its own bucket and is never range-checked.
         If argYear = "其他" Then
             argNewY = argYear
-        ElseIf argYear.CompareTo(FromY) < 0 Then
+        ElseIf argYear.PadLeft(3, "0"c).CompareTo(FromY) < 0 Then
             argNewY = (Integer.Parse(FromY) - 1).ToString("000") & "前"
-        ElseIf argYear.CompareTo(ToY) > 0 Then
+        ElseIf argYear.PadLeft(3, "0"c).CompareTo(ToY) > 0 Then
             argNewY = (Integer.Parse(ToY) + 1).ToString("000") & "後"
         Else
             argNewY = argYear
