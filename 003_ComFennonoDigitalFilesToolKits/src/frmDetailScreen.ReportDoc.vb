@@ -366,13 +366,19 @@ Partial Public Class frmDetailScreen
             ShowErrMsg("產生鑑定報告失敗!-" & ex.Message() & vbNewLine & "Trace:" & ex.StackTrace)
             functionReturnValue = False
         Finally
-            ' Only the COM references are released here; Word itself is not told to quit.
+            ' Word is told to quit when it was never shown to the user, then the COM references are released.
             If g_doc IsNot Nothing Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(g_doc)
                 g_doc = Nothing
             End If
 
             If g_app IsNot Nothing Then
+                If My.Application.CommandLineArgs.Count > 0 OrElse Not functionReturnValue Then
+                    Try
+                        g_app.Quit(Word.WdSaveOptions.wdDoNotSaveChanges)
+                    Catch
+                    End Try
+                End If
                 Runtime.InteropServices.Marshal.ReleaseComObject(g_app)
                 g_app = Nothing
             End If

@@ -34,6 +34,10 @@ Namespace Microsoft.Office.Interop.Word
         wdColorAutomatic = -16777216
     End Enum
 
+    Public Enum WdSaveOptions
+        wdDoNotSaveChanges = 0
+    End Enum
+
     Public Class Application
         Private _visible As Boolean
         Private _documents As New Documents
@@ -52,6 +56,10 @@ Namespace Microsoft.Office.Interop.Word
                 Return _documents
             End Get
         End Property
+
+        ''' <summary>Nothing runs to be closed; the documents are only in memory.</summary>
+        Public Sub Quit(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal OriginalFormat As Object = Nothing, Optional ByVal RouteDocument As Object = Nothing)
+        End Sub
     End Class
 
     Public Class Documents
