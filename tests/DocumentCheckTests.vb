@@ -79,7 +79,7 @@ Public Class DocumentCheckTests
         Dim di As String = WriteDoc(Guid.NewGuid().ToString("N") & ".di", ValidDi.Replace("<受文者>測試區公所</受文者>", "").Replace("</函>", "<附件>多出的元素</附件></函>"))
         Using form As New frmDetailScreen()
             form.Show()
-            Check(form, di)
+            Assert.Equal({"DTD驗證格式錯誤"}, Answering(Sub() Check(form, di)))
             Dim count = Find(Of Label)(form, "labelDTDErrorCountDI")
             Dim detail = Find(Of Label)(form, "labelDTDErrorDetailDI")
             Dim nextErr = Find(Of Button)(form, "buttonDTDNextErrDI")
@@ -94,7 +94,7 @@ Public Class DocumentCheckTests
             Click(prevErr)
             Click(prevErr)
             Assert.Equal("共有2個錯誤,目前在第1個錯誤", count.Text)
-            Assert.Single(LoggedMessages(di))
+            Assert.Equal({"DTD驗證格式錯誤"}, LoggedMessages(di))
         End Using
     End Sub
 
@@ -109,12 +109,12 @@ Public Class DocumentCheckTests
             form.Show()
             Check(form, dm, dmCo:=True)
             Assert.Equal("DTD驗證格式正確", Find(Of Label)(form, "labelDTDErrorDetailDI").Text)
-            Check(form, co, dmCo:=True)
+            Answering(Sub() Check(form, co, dmCo:=True))
             Assert.Equal("共有1個錯誤,目前在第1個錯誤", Find(Of Label)(form, "labelDTDErrorCountDI").Text)
 
             Assert.True(String.IsNullOrEmpty(Find(Of PDFView.PDFViewer)(form, "PdfViewer2").FileName))
             Assert.Equal({"無錯誤"}, LoggedMessages(dm))
-            Assert.Equal({"無錯誤"}, LoggedMessages(co))
+            Assert.Equal({"DTD驗證格式錯誤"}, LoggedMessages(co))
         End Using
     End Sub
 

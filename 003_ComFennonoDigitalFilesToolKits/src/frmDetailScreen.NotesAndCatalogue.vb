@@ -97,11 +97,11 @@ Partial Public Class frmDetailScreen
                     labelDTDErrorCountDI.Visible = False
                 End If
 
-                ' A failed conversion has already been recorded above. This writes the success row
-                ' ("無錯誤") only when err is still empty, which includes the case where RadioDI is
-                ' not checked.
+                ' A failed conversion has already been recorded above. Otherwise the row says whether
+                ' the DTD check found errors ("無錯誤" when err stays empty), which includes the case
+                ' where RadioDI is not checked.
                 If err = "" Then
-                    diFileErrorRecord(filename, err)
+                    diFileErrorRecord(filename, If(fileResult.SchemaErrs.Count > 0, "DTD驗證格式錯誤", err))
                 End If
             End If
 
@@ -318,15 +318,17 @@ Partial Public Class frmDetailScreen
                 nodes(i).InnerText = nodes(i).InnerText & TxtCatNoToAdd.Text
             End If
         Next
-        ' The catalogue file is saved before the classification table is loaded. If the table
-        ' turns out to have no 分類號 nodes, this file has still been written.
-        xmlDocument.Save(txtCatAtt7SavePath.Text)
 
 
         Dim xmlDocument2 = New XmlDocument()
         ' The same resolver, built on AppSettings.DTDPath, serves both documents.
         xmlDocument2.XmlResolver = xmlResolver
-        xmlDocument2.Load(txtCatAtt8SourcePath.Text)
+        Try
+            xmlDocument2.Load(txtCatAtt8SourcePath.Text)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            Return
+        End Try
 
 
         Dim nodes2 = xmlDocument2.SelectNodes("//分類號")
@@ -342,6 +344,7 @@ Partial Public Class frmDetailScreen
                 nodes2(i).InnerText = nodes2(i).InnerText & TxtCatNoToAdd.Text
             End If
         Next
+        xmlDocument.Save(txtCatAtt7SavePath.Text)
         xmlDocument2.Save(txtCatAtt8SavePath.Text)
         MessageBox.Show("批次加入分類號完成")
 
@@ -433,8 +436,8 @@ Partial Public Class frmDetailScreen
                 End If
 
 
-            Catch
-
+            Catch ex As Exception
+                MessageBox.Show(ex.Message)
             End Try
         End If
     End Sub
@@ -467,7 +470,10 @@ Partial Public Class frmDetailScreen
                     End If
 
                 Catch ex As Exception
-
+                    MessageBox.Show("無法順利將電子來文DI檔轉置為PDF，因此無法預覽，請確認是否有安裝JAVA執行環境(JRE)。")
+                    If MsgBox("是否要另開啟檔案?", MsgBoxStyle.YesNo, "提示訊息") = MsgBoxResult.Yes Then
+                        openExtFile(cboDateSwitchDiPath)
+                    End If
                 End Try
             Else
                 MessageBox.Show("電子來文DI檔不存在，因此無法預覽")
@@ -513,7 +519,7 @@ Partial Public Class frmDetailScreen
         Dim num = countFiles(TxtEnvePath.Text)
         pBarEnve.Visible = True
         pBarEnve.Minimum = 1
-        pBarEnve.Maximum = num
+        pBarEnve.Maximum = Math.Max(num, 1)
         pBarEnve.Value = 1
         pBarEnve.Step = 1
         Me.BtnEnveSelectFolder.Enabled = False
@@ -631,7 +637,9 @@ Partial Public Class frmDetailScreen
         Dim dia() As DirectoryInfo = di.GetDirectories()
         For j = 0 To dia.Length - 1
             countFiles1(dia(j).FullName)
-
+            If _break Then
+                Exit Sub
+            End If
         Next
 
         Dim afi() As FileInfo
@@ -646,7 +654,6 @@ Partial Public Class frmDetailScreen
             End If
 
             If _break Then
-                ResetEnveCheck()
                 Exit For
             End If
         Next
