@@ -310,9 +310,11 @@ Partial Public Class frmDetailScreen
       ' log file is written at all.
       xdc.Save(logFilePath)
     Catch ex As Exception
+      Environment.ExitCode = 1
+      If My.Application.CommandLineArgs.Item(3).ToUpper <> "Y" Then ShowWarnMsg(ex.Message)
     End Try
 
-    ' Runs even when building the log failed, because the Try above swallows every error. When the
+    ' Runs even when building the log failed; the failure is then reported by the exit code. When the
     ' fourth command-line argument is "Y", the form closes once the log step ends, so a scripted
     ' run exits without user input.
     If My.Application.CommandLineArgs.Item(3).ToUpper = "Y" Then Me.Close()
@@ -403,7 +405,9 @@ Partial Public Class frmDetailScreen
       RemoveHandler labelMessage1.LostFocus, AddressOf labelMessage_LostFocus
       panelMessage.Visible = False
     Catch ex As Exception
-
+      RemoveHandler labelMessage1.LostFocus, AddressOf labelMessage_LostFocus
+      panelMessage.Visible = False
+      If My.Application.CommandLineArgs.Count = 0 Then ShowWarnMsg(ex.Message) Else Environment.ExitCode = 1
     End Try
   End Sub
 
@@ -535,7 +539,7 @@ Partial Public Class frmDetailScreen
   Private Sub createXMLPathList()
     ' The trailing backslash is trimmed so joining with "\" never doubles it. The timestamp gives
     ' each run a new file name.
-    Dim xmlPathListFileName As String = txXMLPathList.Text.Trim("\") + "\" + "待鑑定電子檔案封裝檔路徑清冊" + GetNowDateTime(2) + ".xml"
+    Dim xmlPathListFileName As String = txXMLPathList.Text.TrimEnd("\"c) + "\" + "待鑑定電子檔案封裝檔路徑清冊" + GetNowDateTime(2) + ".xml"
     If My.Application.CommandLineArgs.Count > 0 Then
       ' With first argument "2AB", the new list path is placed in the verification input box, so
       ' the next step reads this list.
