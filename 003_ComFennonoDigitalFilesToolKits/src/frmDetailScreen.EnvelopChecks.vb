@@ -47,7 +47,6 @@ Partial Public Class frmDetailScreen
         If strOrgName = "" Then strCheckErrMsgResult &= "「檔案移出機關名稱」不可為空白" & Chr(10)
 
         '檢核待封裝電子檔案路徑和封裝檔輸出路徑存在
-        If strDigitFilePath = strEnvelopOutputPath And strDigitFilePath <> "" Then strCheckErrMsgResult &= "「待封裝電子檔案路徑」不可和「電子檔案封裝檔產出路徑」相同" & Chr(10)
 
         If strDigitFilePath = "" Then
             strCheckErrMsgResult &= "「待封裝電子檔案路徑」不可為空白" & Chr(10)
@@ -131,7 +130,12 @@ Partial Public Class frmDetailScreen
                         ' With no resolver, external DTDs and entities referenced by the file are
                         ' not fetched while loading.
                         xd.XmlResolver = Nothing
-                        xd.Load(strMetaDataCasePath)
+                        Try
+                            xd.Load(strMetaDataCasePath)
+                        Catch ex As XmlException
+                            strCheckErrMsgResult &= "詮釋資料(案卷)格式錯誤：" & ex.Message & Chr(10)
+                            log.AddLog("詮釋資料格式錯誤：" & ex.Message)
+                        End Try
 
                         Dim checkcaseEmptyTableData As stringCollection = Me.checkRequestRowValues(xd, "案卷")
                         If checkcaseEmptyTableData.Count > 0 Then
@@ -160,7 +164,12 @@ Partial Public Class frmDetailScreen
 
                         Dim xd As XmlDocument = New XmlDocument
                         xd.XmlResolver = Nothing
-                        xd.Load(strMetaDataDocPath)
+                        Try
+                            xd.Load(strMetaDataDocPath)
+                        Catch ex As XmlException
+                            strCheckErrMsgResult &= "詮釋資料(案件)格式錯誤：" & ex.Message & Chr(10)
+                            log.AddLog("詮釋資料格式錯誤：" & ex.Message)
+                        End Try
 
                         Dim checkdocEmptyTableData As stringCollection = Me.checkRequestRowValues(xd, "案件")
                         If checkdocEmptyTableData.Count > 0 Then
@@ -247,10 +256,10 @@ Partial Public Class frmDetailScreen
             ' document node is walked on its own.
             If type = "案卷" Then
                 Dim nodeList As XmlNodeList = xd.SelectNodes("//案卷")
-                ' A case lacking year, class or case number throws here and stops the whole walk.
-                ' Entries found so far are kept.
-                Try
-                    For j = 0 To nodeList.Count - 1
+                ' A case lacking year, class or case number throws here and is skipped; the walk
+                ' goes on with the next case.
+                For j = 0 To nodeList.Count - 1
+                    Try
                         year = nodeList(j).SelectSingleNode(".//年度號").InnerText
                         classNo = nodeList(j).SelectSingleNode(".//分類號").InnerText
                         caseNo = nodeList(j).SelectSingleNode(".//案次號").InnerText
@@ -294,8 +303,8 @@ Partial Public Class frmDetailScreen
                         Dim caseNodeList As XmlNodeList
                         caseNodeList = nodeList(j).SelectNodes(".//案件資訊 | .//案件")
                         For p = 0 To caseNodeList.Count - 1
-                            volumeNo = nodeList(p).SelectSingleNode(".//卷次號").InnerText
-                            directoryNo = nodeList(p).SelectSingleNode(".//目次號").InnerText
+                            volumeNo = caseNodeList(p).SelectSingleNode(".//卷次號").InnerText
+                            directoryNo = caseNodeList(p).SelectSingleNode(".//目次號").InnerText
                             hierarchyCode = year & "=" & classNo & "=" & caseNo & "=" & volumeNo & "=" & directoryNo
                             For i = 0 To docHeaderList.Count - 1
                                 Dim node As XmlNode = caseNodeList(p).SelectSingleNode(".//" & docHeaderList(i))
@@ -325,17 +334,19 @@ Partial Public Class frmDetailScreen
 
                             Next
                         Next
-                    Next
-                Catch ex As Exception
-                End Try
+                    Catch ex As Exception
+                    End Try
+                Next
             Else
-                Try
-                    Dim nodeList As XmlNodeList = xd.SelectNodes("//案件")
-                    For j = 0 To nodeList.Count - 1
+                Dim nodeList As XmlNodeList = xd.SelectNodes("//案件")
+                ' A document lacking year, class, case or volume number is skipped; the walk goes on
+                ' with the next document.
+                For j = 0 To nodeList.Count - 1
+                    Try
                         year = nodeList(j).SelectSingleNode(".//年度號").InnerText
                         classNo = nodeList(j).SelectSingleNode(".//分類號").InnerText
                         caseNo = nodeList(j).SelectSingleNode(".//案次號").InnerText
-                        volumeNo = nodeList(j).SelectSingleNode("//卷次號").InnerText
+                        volumeNo = nodeList(j).SelectSingleNode(".//卷次號").InnerText
                         directoryNo = nodeList(j).SelectSingleNode(".//目次號").InnerText
                         hierarchyCode = year & "=" & classNo & "=" & caseNo & "=" & volumeNo & "=" & directoryNo
                         For i = 0 To docHeaderList.Count - 1
@@ -363,9 +374,9 @@ Partial Public Class frmDetailScreen
                             End Try
 
                         Next
-                    Next
-                Catch ex As Exception
-                End Try
+                    Catch ex As Exception
+                    End Try
+                Next
             End If
         End If
         Return result
@@ -390,7 +401,7 @@ Partial Public Class frmDetailScreen
             ' encoding for non-ASCII folder names.
             Using objStreamReader As StreamReader = New StreamReader(argFilePath, System.Text.Encoding.Default)
                 Dim content As String = objStreamReader.ReadLine()
-                Dim columns() As String = content.Split(",")
+                Dim columns() As String = If(content, "").Split(",")
                 Dim CountOfColumns As Integer = columns.Length
                 While objStreamReader.Peek() >= 0
                     Try
@@ -437,29 +448,33 @@ Partial Public Class frmDetailScreen
             DataTable.DefaultView.RowFilter = "DigitFileFlderPath <> ''"
             For cnt As Integer = 0 To DataTable.DefaultView.Count - 1
                 strDigitFileFolderPath = DataTable.DefaultView.Item(cnt).Item("DigitFileFlderPath")
+                Try
 
-                ' A DTD file absent from the DTDS folder is skipped for every folder.
-                If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.Att4DTDFile) Then
-                    ' File.Copy without overwrite throws if the target exists, so the old copy is
-                    ' deleted first. Deleting an absent file does not throw.
-                    System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.Att4DTDFile)
-                    System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.Att4DTDFile, strDigitFileFolderPath & "\" & My.Settings.Att4DTDFile)
-                End If
+                    ' A DTD file absent from the DTDS folder is skipped for every folder.
+                    If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.Att4DTDFile) Then
+                        ' File.Copy without overwrite throws if the target exists, so the old copy is
+                        ' deleted first. Deleting an absent file does not throw.
+                        System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.Att4DTDFile)
+                        System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.Att4DTDFile, strDigitFileFolderPath & "\" & My.Settings.Att4DTDFile)
+                    End If
 
-                If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileBasicTagFile) Then
-                    System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileBasicTagFile)
-                    System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileBasicTagFile, strDigitFileFolderPath & "\" & My.Settings.FileBasicTagFile)
-                End If
+                    If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileBasicTagFile) Then
+                        System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileBasicTagFile)
+                        System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileBasicTagFile, strDigitFileFolderPath & "\" & My.Settings.FileBasicTagFile)
+                    End If
 
-                If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileInternalTagFile) Then
-                    System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileInternalTagFile)
-                    System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileInternalTagFile, strDigitFileFolderPath & "\" & My.Settings.FileInternalTagFile)
-                End If
+                    If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileInternalTagFile) Then
+                        System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileInternalTagFile)
+                        System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileInternalTagFile, strDigitFileFolderPath & "\" & My.Settings.FileInternalTagFile)
+                    End If
 
-                If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileTransferTagFile) Then
-                    System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileTransferTagFile)
-                    System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileTransferTagFile, strDigitFileFolderPath & "\" & My.Settings.FileTransferTagFile)
-                End If
+                    If System.IO.File.Exists(Application.StartupPath & "\DTDS\" & My.Settings.FileTransferTagFile) Then
+                        System.IO.File.Delete(strDigitFileFolderPath & "\" & My.Settings.FileTransferTagFile)
+                        System.IO.File.Copy(Application.StartupPath & "\DTDS\" & My.Settings.FileTransferTagFile, strDigitFileFolderPath & "\" & My.Settings.FileTransferTagFile)
+                    End If
+                Catch ex As Exception
+                    log.AddLog("複製電子檔案詮釋資料DTD檔案發生錯誤。")
+                End Try
             Next
         Catch ex As Exception
             log.AddLog("複製電子檔案詮釋資料DTD檔案發生錯誤。")
@@ -515,26 +530,34 @@ Partial Public Class frmDetailScreen
             Dim returnCert As X509Certificate2 = Nothing
 
             Dim certificateEnum As X509Certificate2Enumerator = returnCollection.GetEnumerator
-            Dim rsaCryptoIni = New System.Security.Cryptography.RSACryptoServiceProvider(cspcardParamIni)
+            Dim rsaCryptoIni As System.Security.Cryptography.RSACryptoServiceProvider = Nothing
+            Try
+                rsaCryptoIni = New System.Security.Cryptography.RSACryptoServiceProvider(cspcardParamIni)
 
-            'For each certificate confirm the privatekey present in card
-            Dim Dinp As Byte() = System.Text.Encoding.Default.GetBytes("123")
-            ' Signs a fixed sample once with the card's private key. Each store certificate's
-            ' public key is then tried against this signature, and the first that verifies is
-            ' taken as the certificate paired with the card key.
-            Dim Dsig As Byte() = rsaCryptoIni.SignData(Dinp, hashAlg1)
-            While certificateEnum.MoveNext()
-                card = certificateEnum.Current
+                'For each certificate confirm the privatekey present in card
+                Dim Dinp As Byte() = System.Text.Encoding.Default.GetBytes("123")
+                ' Signs a fixed sample once with the card's private key. Each store certificate's
+                ' public key is then tried against this signature, and the first that verifies is
+                ' taken as the certificate paired with the card key.
+                Dim Dsig As Byte() = rsaCryptoIni.SignData(Dinp, hashAlg1)
+                While certificateEnum.MoveNext()
+                    card = certificateEnum.Current
 
-                'if the certificate privatekey present in card
-                If TryCast(card.PublicKey.Key, Security.Cryptography.RSACryptoServiceProvider).VerifyData(Dinp, hashAlg1, Dsig) Then
-                    returnCert = card
-                    Exit While
-                End If
-            End While
-
-            mark.Close()
-            rsaCryptoIni.Clear()
+                    'if the certificate privatekey present in card
+                    Dim cardKey As Security.Cryptography.RSACryptoServiceProvider = Nothing
+                    Try
+                        cardKey = TryCast(card.PublicKey.Key, Security.Cryptography.RSACryptoServiceProvider)
+                    Catch ex As Exception
+                    End Try
+                    If cardKey IsNot Nothing AndAlso cardKey.VerifyData(Dinp, hashAlg1, Dsig) Then
+                        returnCert = card
+                        Exit While
+                    End If
+                End While
+            Finally
+                mark.Close()
+                If rsaCryptoIni IsNot Nothing Then rsaCryptoIni.Clear()
+            End Try
 
             If returnCert Is Nothing Then       '如果無法讀取憑證
                 Return "該憑證尚未註冊，請辦理註冊程序，可參閱安裝及操作手冊！"
