@@ -35,7 +35,7 @@ Partial Public Class frmDetailScreen
             Dim new_hashAlg As HashAlgorithm = HashAlgorithm.Create(hashAlgorithmName)
 
             Using new_hashAlg
-                Using new_Fs As System.IO.Stream = New System.IO.FileStream(hashingStandardWhiteList, FileMode.Open)
+                Using new_Fs As System.IO.Stream = New System.IO.FileStream(hashingStandardWhiteList, FileMode.Open, FileAccess.Read)
                     Dim newStndByte() As Byte = new_hashAlg.ComputeHash(new_Fs)
                     Dim new_sOutput As New System.Text.StringBuilder(newStndByte.Length)
                     For Each newByte In newStndByte
@@ -293,7 +293,7 @@ Partial Public Class frmDetailScreen
         Dim hashAlg As HashAlgorithm = HashAlgorithm.Create(hashAlgorithmName)
 
         Using hashAlg
-            Using Fs As System.IO.Stream = New System.IO.FileStream(fileName, FileMode.Open)
+            Using Fs As System.IO.Stream = New System.IO.FileStream(fileName, FileMode.Open, FileAccess.Read)
                 Dim hashByte() As Byte = hashAlg.ComputeHash(Fs)
                 Dim sOutput As New System.Text.StringBuilder(hashByte.Length)
                 For Each hByte In hashByte
@@ -334,10 +334,10 @@ Partial Public Class frmDetailScreen
         Dim doc As New XmlDocument()
 
         doc.XmlResolver = Nothing
-        doc.Load(filePath)
         Dim x509Cer As X509Certificate2 = Nothing
         Dim x509Cer1 As X509Certificate2 = Nothing
         Try
+            doc.Load(filePath)
             Dim CipherValue As XmlNode = doc.DocumentElement.SelectSingleNode("//CipherValue")
             Dim X509Certificate As XmlNode = doc.DocumentElement.SelectSingleNode("//EncryptedKey/KeyInfo/X509Data/X509Certificate")
 
@@ -414,7 +414,7 @@ Partial Public Class frmDetailScreen
                     Dim packetFile As New FileInfo(smallPacketFile)
                     Dim desFile As String = Path.Combine(desPath, bigPacketName, packetFile.Name)
                     My.Computer.FileSystem.CreateDirectory(Path.GetDirectoryName(desFile))
-                    Using sourceStream As New FileStream(packetFile.FullName, FileMode.Open)
+                    Using sourceStream As New FileStream(packetFile.FullName, FileMode.Open, FileAccess.Read)
                         Using targetStream As New FileStream(desFile, FileMode.Create)
                             Dim tdes As New TripleDESCryptoServiceProvider()
                             tdes.Key = symmetricKey
@@ -449,7 +449,7 @@ Partial Public Class frmDetailScreen
                     Dim DirStructureFile As New FileInfo(directory)
                     Dim desFile As String = Path.Combine(desPath, bigPacketName, DirStructureFile.FullName.Substring(bigPacket.Length).TrimStart("\"c, "/"c))
                     My.Computer.FileSystem.CreateDirectory(Path.GetDirectoryName(desFile))
-                    Using sourceStream As New FileStream(DirStructureFile.FullName, FileMode.Open)
+                    Using sourceStream As New FileStream(DirStructureFile.FullName, FileMode.Open, FileAccess.Read)
                         Using targetStream As New FileStream(desFile, FileMode.Create)
                             Dim tdes As New TripleDESCryptoServiceProvider()
                             tdes.Key = symmetricKey
