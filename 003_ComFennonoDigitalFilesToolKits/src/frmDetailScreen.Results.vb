@@ -151,7 +151,8 @@ Partial Public Class frmDetailScreen
             End If
 
 
-            ' This label is written only when at least one file was decrypted.
+            ' This label is cleared first and filled only when at least one file was decrypted.
+            Me.labelExtFileDesStatus.Text = ""
             If xf.檔案解密集合.Count > 0 Then
                 Me.labelExtFileDesStatus.Text = "外部檔案檔案解密" & vbLf
                 For i As Integer = 0 To xf.檔案解密集合.Count - 1
@@ -453,7 +454,7 @@ Partial Public Class frmDetailScreen
                     For i As Integer = 0 To xf.必要欄位輸入錯誤集合.Count - 1
                         If xf.必要欄位輸入錯誤集合(i) = "缺少文書本文檔" Or xf.必要欄位輸入錯誤集合(i) = "應有最後一版文書本文檔(di)" Then
                             Dim labelNotInput As New Label
-                            yy = yy + labelDataValid.Height + 10
+                            If yy = 0 Then yy = labelDataValid.Height + 10
                             labelNotInput.Top = yy
                             labelNotInput.Text = _
                                 String.Format("{0} ", xf.必要欄位輸入錯誤集合(i))
