@@ -58,9 +58,9 @@ Partial Public Class frmDetailScreen
                 ' Green is set before the text is built. If the certificate is Nothing, NotBefore
                 ' throws and the catch replaces everything built so far with "錯誤的憑證".
                 lbInfo.ForeColor = Color.Green
-                ' signTime of 1900/1/1 means no signing time. The check matches only when the
-                ' culture's short date pattern renders that date as "1900/1/1".
-                lbInfo.Text += " ; 憑證有效期間自" & xf.憑證陣列(j).X509Certificate.NotBefore.ToString() & " 至:" & xf.憑證陣列(j).X509Certificate.NotAfter.ToString() & IIf(xf.憑證陣列(j).signTime.ToShortDateString = "1900/1/1", "", "  簽章時間:" + xf.憑證陣列(j).signTime.ToString())
+                ' signTime of 1900/1/1 means no signing time. The check compares the date itself,
+                ' whatever the culture's short date pattern.
+                lbInfo.Text += " ; 憑證有效期間自" & xf.憑證陣列(j).X509Certificate.NotBefore.ToString() & " 至:" & xf.憑證陣列(j).X509Certificate.NotAfter.ToString() & IIf(xf.憑證陣列(j).signTime.Date = New Date(1900, 1, 1), "", "  簽章時間:" + xf.憑證陣列(j).signTime.ToString())
             Catch ex As Exception
                 lbInfo.Text = "錯誤的憑證"
             End Try
@@ -71,7 +71,7 @@ Partial Public Class frmDetailScreen
                 Dim _StracNodeNotAfter As String = xf.憑證陣列(j).X509Certificate.NotAfter
                 Dim _StrSignTime As String = xf.憑證陣列(j).signTime
                 Dim _StrNodeNotBefore As String = xf.憑證陣列(j).X509Certificate.NotBefore
-                If xf.憑證陣列(j).signTime.ToShortDateString <> "1900/1/1" Then
+                If xf.憑證陣列(j).signTime.Date <> New Date(1900, 1, 1) Then
                     ' Both sides are fixed-width 12-digit strings, so comparing them as text gives
                     ' the same order as comparing the times, to the minute; seconds are ignored.
                     If xf.憑證陣列(j).X509Certificate.NotAfter.ToString("yyyyMMddHHmm") < xf.憑證陣列(j).signTime.ToString("yyyyMMddHHmm") Or xf.憑證陣列(j).X509Certificate.NotBefore.ToString("yyyyMMddHHmm") > xf.憑證陣列(j).signTime.ToString("yyyyMMddHHmm") Then
