@@ -523,7 +523,7 @@ Partial Public Class XMLFile
                 End If
 
                 _crs(i).signTime = verifiedDate
-                If Not _crs(i).signTime.ToShortDateString = "1900/1/1" Then
+                If _crs(i).signTime.Date <> New Date(1900, 1, 1) Then
                     Try
                         If _crs(i).X509Certificate.NotAfter.ToString("yyyyMMddHHmm") < _crs(i).signTime.ToString("yyyyMMddHHmm") Or _crs(i).X509Certificate.NotBefore.ToString("yyyyMMddHHmm") > _crs(i).signTime.ToString("yyyyMMddHHmm") Then
                             _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.時戳錯誤
