@@ -577,7 +577,7 @@ Partial Public Class XMLFile
                 Else
                     Dim CA_Hash As String = My.Computer.FileSystem.ReadAllText(System.AppDomain.CurrentDomain.BaseDirectory + "\Datas\CA_Hash.txt")
                     Using h As HashAlgorithm = HashAlgorithm.Create(HashMethod)
-                        Using whiteListStream As Stream = New FileStream(xmlFilePath, FileMode.Open)
+                        Using whiteListStream As Stream = New FileStream(xmlFilePath, FileMode.Open, FileAccess.Read)
                             Dim hash As Byte() = h.ComputeHash(whiteListStream)
                             Dim str As New System.Text.StringBuilder(hash.Length)
                             For Each b As Byte In hash
