@@ -9,6 +9,7 @@ Partial Public Class XMLFile
         '紀錄暫存用的文件夾識別碼，再強制基層非文書業務角色情形
         Dim fidCach As New Hashtable
         Dim fodCach As New Hashtable
+        Dim folderCach As New Hashtable
         Dim sign As SignNode = ftn.signNode
 
         ' Cleared first so that calling this again on the same node does not duplicate children.
@@ -376,7 +377,7 @@ Partial Public Class XMLFile
 
                                 ' A Hashtable indexer returns Nothing for an absent key. That lets
                                 ' the same folder id produce only one 文稿 node.
-                                If fidCach(nl(j).Attributes("文件夾識別碼").Value) Is Nothing Then
+                                If folderCach(nl(j).Attributes("文件夾識別碼").Value) Is Nothing Then
                                     ' When file entries carry 原始檔序號, only drafts belonging to the
                                     ' selected sign point get a folder node. Otherwise every draft
                                     ' reached does.
@@ -387,7 +388,7 @@ Partial Public Class XMLFile
                                                 cacheTN.Text = "文稿"
                                                 ftn.Nodes.Add(cacheTN)
                                                 Try
-                                                    fidCach.Add(nl(j).Attributes("文件夾識別碼").Value, cacheTN)
+                                                    folderCach.Add(nl(j).Attributes("文件夾識別碼").Value, cacheTN)
                                                 Catch ex As Exception
                                                 End Try
                                             End If
@@ -397,7 +398,7 @@ Partial Public Class XMLFile
                                         cacheTN.Text = "文稿"
                                         ftn.Nodes.Add(cacheTN)
                                         Try
-                                            fidCach.Add(nl(j).Attributes("文件夾識別碼").Value, cacheTN)
+                                            folderCach.Add(nl(j).Attributes("文件夾識別碼").Value, cacheTN)
                                         Catch ex As Exception
                                         End Try
                                     End If
