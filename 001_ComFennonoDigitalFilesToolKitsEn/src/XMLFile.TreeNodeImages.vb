@@ -383,6 +383,9 @@ Partial Public Class XMLFile
                                 Else
                                     g.DrawString(文字內容, _font, sb, X, Y)
                                 End If
+                                _font.Dispose()
+                                sb.Dispose()
+                                If StrFormat IsNot Nothing Then StrFormat.Dispose()
                             ' Unlike 文字意見, these fields have no defaults: a missing 文字內容 or 位置
                             ' throws out of makeImage. Only a marker icon is drawn, and the note
                             ' is kept in 貼式物件集合, which is cleared at the start of each render.
