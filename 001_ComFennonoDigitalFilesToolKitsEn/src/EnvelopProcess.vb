@@ -1404,6 +1404,7 @@ Public Class EnvelopProcess
                 Dim vsc As New X509Store(StoreName.My)
                 vsc.Open(OpenFlags.ReadOnly)
                 Dim CADSCerts As X509Certificate2Collection = vsc.Certificates
+                vsc.Close()
                 Dim cadsCert As X509Certificate2 = Nothing
                 Dim certEnum As X509Certificate2Enumerator = CADSCerts.GetEnumerator()
 
