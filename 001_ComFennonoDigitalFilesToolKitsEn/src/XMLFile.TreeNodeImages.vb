@@ -435,6 +435,7 @@ Partial Public Class XMLFile
                                         Dim ms As New System.IO.MemoryStream()
                                         Dim bytes() As Byte = _ink.Save(Microsoft.Ink.PersistenceFormat.Gif)
                                         ms.Write(bytes, 0, bytes.Length)
+                                        ms.Position = 0
                                         Dim tmpImg As Bitmap = TryCast(Bitmap.FromStream(ms), System.Drawing.Bitmap)
                                         ms.Close()
                                         ms.Dispose()
