@@ -93,19 +93,19 @@ Partial Public Class XMLFile
             '*********************************2020.05.15 修改加入逐筆檢查日期格是否正確  START*********************************
             '案件
             Try
-                Dim uuuuu As String, mmmm As String, ccc As String, ddd As String, eee As String, rrr As String
+                Dim year As String, classNo As String, caseNo As String, volumeNo As String, directoryNo As String, hierarchyCode As String
                 Dim xn2 As XmlNodeList
                 Dim lastError As Exception
 
                 '案卷
                 For i As Integer = 0 To files.Count - 1
-                    ' rrr keys the volume as 年度號=分類號=案次號, for example "110=0101=3". If a
+                    ' hierarchyCode keys the volume as 年度號=分類號=案次號, for example "110=0101=3". If a
                     ' volume lacks one of these, the exception is caught by the outer Try,
                     ' which ends the volume pass for all remaining volumes.
-                    uuuuu = files(i).SelectSingleNode(".//年度號").InnerText
-                    mmmm = files(i).SelectSingleNode(".//分類號").InnerText
-                    ccc = files(i).SelectSingleNode(".//案次號").InnerText
-                    rrr = uuuuu & "=" & mmmm & "=" & ccc
+                    year = files(i).SelectSingleNode(".//年度號").InnerText
+                    classNo = files(i).SelectSingleNode(".//分類號").InnerText
+                    caseNo = files(i).SelectSingleNode(".//案次號").InnerText
+                    hierarchyCode = year & "=" & classNo & "=" & caseNo
 
 
                     For k As Integer = 0 To pks.Count - 1 '案卷節點內屬性檢核
@@ -119,13 +119,13 @@ Partial Public Class XMLFile
                             ' The element's own text is not checked.
                             If xnNode.Name = "密等" Then
                                 If xnNode.Attributes.Count = 0 Then
-                                    _必要欄位未輸入集合.Add("案卷(" & rrr & ") " & xnNode.Name & "的「代碼」屬性")
+                                    _必要欄位未輸入集合.Add("案卷(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」屬性")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     ' Only "" and a single space count as blank. Two spaces or
                                     ' a tab pass.
                                     If xnNode.Attributes(0).Value = "" Or xnNode.Attributes(0).Value = " " Then
-                                        _必要欄位未輸入集合.Add("案卷(" & rrr & ") " & xnNode.Name & "的「代碼」值")
+                                        _必要欄位未輸入集合.Add("案卷(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」值")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
@@ -138,14 +138,14 @@ Partial Public Class XMLFile
                                     Dim str6 As String = xnNode.InnerText
                                     If str6 = "" Or str6 = " " Then
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                        _必要欄位未輸入集合.Add("案卷(" & rrr & ") " & xnNode.Name)
+                                        _必要欄位未輸入集合.Add("案卷(" & hierarchyCode & ") " & xnNode.Name)
                                     End If
                                 Else
                                     For j = 0 To xnNode.ChildNodes.Count - 1
                                         Dim str7 As String = xnNode.ChildNodes(j).InnerText
                                         If str7 = "" Or str7 = " " Then
                                             _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                            _必要欄位未輸入集合.Add("案卷(" & rrr & ") " & xnNode.Name & "(" & xnNode.ChildNodes(j).Name & ")")
+                                            _必要欄位未輸入集合.Add("案卷(" & hierarchyCode & ") " & xnNode.Name & "(" & xnNode.ChildNodes(j).Name & ")")
                                         End If
                                     Next
                                 End If
@@ -167,9 +167,9 @@ Partial Public Class XMLFile
                         ' 卷次號 comes from the volume, not the case, and becomes the fourth key
                         ' part, for example "110=0101=3=1=005". A case without 目次號 ends the
                         ' whole pass through the outer Try.
-                        ddd = files(i).SelectSingleNode(".//卷次號").InnerText
-                        eee = xn2(j).SelectSingleNode(".//目次號").InnerText
-                        rrr = uuuuu & "=" & mmmm & "=" & ccc & "=" & ddd & "=" & eee
+                        volumeNo = files(i).SelectSingleNode(".//卷次號").InnerText
+                        directoryNo = xn2(j).SelectSingleNode(".//目次號").InnerText
+                        hierarchyCode = year & "=" & classNo & "=" & caseNo & "=" & volumeNo & "=" & directoryNo
 
                         For k = 0 To filePks.Count - 1
                             Dim xn3 As XmlNode = xn2(j).SelectSingleNode(".//" & filePks(k))
@@ -181,28 +181,28 @@ Partial Public Class XMLFile
                                 ' name needs non-blank text.
                                 If xn3.Name = "密等" Then
                                     If xn3.Attributes.Count = 0 Then
-                                        _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xn3.Name & "的「代碼」屬性")
+                                        _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xn3.Name & "的「代碼」屬性")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     Else
                                         If xn3.Attributes(0).Value = "" Or xn3.Attributes(0).Value = " " Then
-                                            _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xn3.Name & "的「代碼」值")
+                                            _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xn3.Name & "的「代碼」值")
                                             _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                         End If
                                     End If
                                 ElseIf xn3.Name = "檔案類別" Then
                                     If xn3.Attributes.Count = 0 Then
-                                        _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xn3.Name & "的「代碼」屬性")
+                                        _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xn3.Name & "的「代碼」屬性")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     Else
                                         If xn3.Attributes(0).Value = "" Or xn3.Attributes(0).Value = " " Then
-                                            _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xn3.Name & "的「代碼」值")
+                                            _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xn3.Name & "的「代碼」值")
                                             _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                         End If
                                     End If
                                 Else
                                     If str = "" Or str = " " Then
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                        _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xn3.Name)
+                                        _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xn3.Name)
                                     End If
                                 End If
                             Catch exception_ As Exception
@@ -217,7 +217,7 @@ Partial Public Class XMLFile
 
             '案件
             Try
-                Dim uuuuu As String, mmmm As String, ccc As String, ddd As String, eee As String, rrr As String
+                Dim year As String, classNo As String, caseNo As String, volumeNo As String, directoryNo As String, hierarchyCode As String
                 Dim caseNodes As XmlNodeList
                 Dim errorText As String
 
@@ -228,13 +228,13 @@ Partial Public Class XMLFile
                 caseNodes = xd.SelectNodes("//案件")
                 For i As Integer = 0 To caseNodes.Count - 1
 
-                    uuuuu = caseNodes(i).SelectSingleNode(".//年度號").InnerText
-                    mmmm = caseNodes(i).SelectSingleNode(".//分類號").InnerText
-                    ccc = caseNodes(i).SelectSingleNode(".//案次號").InnerText
+                    year = caseNodes(i).SelectSingleNode(".//年度號").InnerText
+                    classNo = caseNodes(i).SelectSingleNode(".//分類號").InnerText
+                    caseNo = caseNodes(i).SelectSingleNode(".//案次號").InnerText
                     ' The case's own 卷次號, else that of the 案卷 around it, else the document's first.
-                    ddd = If(If(caseNodes(i).SelectSingleNode(".//卷次號"), caseNodes(i).SelectSingleNode("ancestor::*[卷次號][1]/卷次號")), caseNodes(i).SelectSingleNode("//卷次號")).InnerText
-                    eee = caseNodes(i).SelectSingleNode(".//目次號").InnerText
-                    rrr = uuuuu & "=" & mmmm & "=" & ccc & "=" & ddd & "=" & eee
+                    volumeNo = If(If(caseNodes(i).SelectSingleNode(".//卷次號"), caseNodes(i).SelectSingleNode("ancestor::*[卷次號][1]/卷次號")), caseNodes(i).SelectSingleNode("//卷次號")).InnerText
+                    directoryNo = caseNodes(i).SelectSingleNode(".//目次號").InnerText
+                    hierarchyCode = year & "=" & classNo & "=" & caseNo & "=" & volumeNo & "=" & directoryNo
 
 
                     For k = 0 To filePks.Count - 1
@@ -248,21 +248,21 @@ Partial Public Class XMLFile
 
                             If xnNode.Name = "密等" Then
                                 If xnNode.Attributes.Count = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的「代碼」屬性")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」屬性")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.Attributes(0).Value = "" Or xnNode.Attributes(0).Value = " " Then
-                                        _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的「代碼」值")
+                                        _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」值")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
                             ElseIf xnNode.Name = "檔案類別" Then
                                 If xnNode.Attributes.Count = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的「代碼」屬性")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」屬性")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.Attributes(0).Value = "" Or xnNode.Attributes(0).Value = " " Then
-                                        _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的「代碼」值")
+                                        _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的「代碼」值")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
@@ -271,31 +271,31 @@ Partial Public Class XMLFile
                                 ' 4, 目次號 3 and 機關代碼 10 characters. An empty value goes to
                                 ' 必要欄位未輸入集合. An over-long value goes to 必要欄位輸入錯誤集合.
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 300 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
                             ElseIf xnNode.Name = "年度號" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 4 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
                             ElseIf xnNode.Name = "分類號" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 20 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
 
 
@@ -305,11 +305,11 @@ Partial Public Class XMLFile
                                 End If
                             ElseIf xnNode.Name = "案次號" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 300 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
 
 
@@ -317,72 +317,72 @@ Partial Public Class XMLFile
                                 End If
                             ElseIf xnNode.Name = "卷次號" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 4 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                     End If
                                 End If
                             ElseIf xnNode.Name = "目次號" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 3 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
 
                                     End If
                                 End If
                             ElseIf xnNode.Name = "機關代碼" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 Else
                                     If xnNode.InnerText.Trim.Length > 10 Then
-                                        _必要欄位輸入錯誤集合.Add("案件(" & rrr & ") " & xnNode.Name & "的值 長度錯誤")
+                                        _必要欄位輸入錯誤集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的值 長度錯誤")
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
 
                                     End If
                                 End If
                             ElseIf xnNode.Name = "文件產生日期" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 End If
                                 ' This runs whether or not the value was empty. The slash test
                                 ' uses the untrimmed text, so "2020/05/15" is flagged.
                                 If Not str.IndexOfAny("/") = -1 Then
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                    _違反原則集合.Add("案件(" & rrr & ") " & xnNode.Name & " 日期不應包含'/'符號")
+                                    _違反原則集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & " 日期不應包含'/'符號")
                                 End If
                             ElseIf xnNode.Name = "電子檔案名稱" Then
 
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 End If
                             ElseIf xnNode.Name = "電子檔案確認日期" Then
                                 If xnNode.InnerText.Trim.Length = 0 Then
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name & "的 值")
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & "的 值")
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
                                 End If
 
                                 If Not str.IndexOfAny("/") = -1 Then
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                    _違反原則集合.Add("案件(" & rrr & ") " & xnNode.Name & " 日期不應包含'/'符號")
+                                    _違反原則集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & " 日期不應包含'/'符號")
                                 End If
                             Else
                                 ' Names with no rule of their own need only non-blank text.
                                 If str = "" Or str = " " Then
                                     _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                    _必要欄位未輸入集合.Add("案件(" & rrr & ") " & xnNode.Name)
+                                    _必要欄位未輸入集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name)
                                 ElseIf Not str.IndexOfAny("/") = -1 Then
                                     If xnNode.Name = "電子檔案確認日期" Or xnNode.Name = "文件產生日期" Then
                                         _xMLFile驗證結果 = _xMLFile驗證結果 Or XMLFile驗證結果.資料錯誤
-                                        _違反原則集合.Add("案件(" & rrr & ") " & xnNode.Name & " 日期不應包含'/'符號")
+                                        _違反原則集合.Add("案件(" & hierarchyCode & ") " & xnNode.Name & " 日期不應包含'/'符號")
                                     End If
                                 End If
                             End If
