@@ -16,15 +16,15 @@ Partial Public Class XMLFile
         If imgDataNode.GetType.Equals(GetType(ScanImageDataNode)) Then
             Dim resultImage As Image = Nothing
             Dim imgStream As Stream = Nothing
-            Dim xxx As ScanImageDataNode = TryCast(imgDataNode, ScanImageDataNode)
+            Dim scanNode As ScanImageDataNode = TryCast(imgDataNode, ScanImageDataNode)
             ' A missing file or one outside _filePath returns Nothing without being recorded. Only
             ' a load failure is added to ErrFileCollection.
-            If File.Exists(_filePath & "\" & xxx.Text) AndAlso isUnderFolder(_filePath, _filePath & "\" & xxx.Text) Then
+            If File.Exists(_filePath & "\" & scanNode.Text) AndAlso isUnderFolder(_filePath, _filePath & "\" & scanNode.Text) Then
                 Try
-                    imgStream = _sp.getStream(_filePath & "\" & xxx.Text)
+                    imgStream = _sp.getStream(_filePath & "\" & scanNode.Text)
                     resultImage = Image.FromStream(imgStream)
                 Catch ex As Exception
-                    imgDataNode.ErrFileCollection.Add(_filePath & "\" & xxx.Text)
+                    imgDataNode.ErrFileCollection.Add(_filePath & "\" & scanNode.Text)
                     Return Nothing
                 Finally
 

@@ -315,15 +315,8 @@ Partial Public Class frmDetailScreen
             End If
             xd = Nothing
 
-            Dim zz As Boolean = False
             ' Success is judged only by whether the PDF file exists afterwards.
             If File.Exists(pdfPath) Then
-                zz = True
-            Else
-                zz = False
-            End If
-
-            If zz Then
                 PdfViewer1.UseXPDF = False
                 PdfViewer1.FileName = pdfPath
             Else
