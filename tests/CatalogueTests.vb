@@ -43,12 +43,12 @@ Public Class CatalogueTests
         Click(Find(Of Button)(form, "BtnAddNote"))
     End Sub
 
-    ''' <summary>開啟批次修改分類號，填好兩個來源、兩個存檔路徑與附加內容，按修改分類號</summary>
-    Private Shared Function ChangeCatNo(form As frmDetailScreen, dir As String, toAdd As String, Optional suffix As Boolean = False) As List(Of String)
+    ''' <summary>開啟批次修改分類號，填好兩個來源、兩個存檔路徑與附加內容，按修改分類號；table 為 Nothing 時分類表不存在</summary>
+    Private Shared Function ChangeCatNo(form As frmDetailScreen, dir As String, toAdd As String, Optional suffix As Boolean = False, Optional table As String = ClassificationTable) As List(Of String)
         Click(Find(Of Label)(form, "lblMenu3"))
         Click(Find(Of Label)(form, "lblSubMenu3_3"))
         File.WriteAllText(Path.Combine(dir, "folder.xml"), FolderCatalogue)
-        File.WriteAllText(Path.Combine(dir, "class.xml"), ClassificationTable)
+        If table IsNot Nothing Then File.WriteAllText(Path.Combine(dir, "class.xml"), table)
         Find(Of TextBox)(form, "txtCatAtt7SourcePath").Text = Path.Combine(dir, "folder.xml")
         Find(Of TextBox)(form, "txtCatAtt8SourcePath").Text = Path.Combine(dir, "class.xml")
         If suffix Then
@@ -121,6 +121,19 @@ Public Class CatalogueTests
         End Using
         Assert.Equal({"0101-9", "0102-9"}, CatNos(Path.Combine(dir, "folder_new.xml")))
         Assert.Equal({"0101-9", "0102-9"}, CatNos(Path.Combine(dir, "class_new.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub MissingTableOrTableWithoutCatNosIsRefusedAndNoCatalogueIsSaved()
+        Dim dir As String = NewTempDir()
+        Using form As New frmDetailScreen()
+            form.Show()
+            ' 分類表不存在
+            Assert.Single(ChangeCatNo(form, dir, "A-", table:=Nothing))
+            Assert.False(File.Exists(Path.Combine(dir, "folder_new.xml")))
+            Assert.Equal({"分類號節點，請確定輸入的XML是正確的分類表"}, ChangeCatNo(form, dir, "A-", table:="<檔案分類></檔案分類>"))
+            Assert.False(File.Exists(Path.Combine(dir, "folder_new.xml")))
+        End Using
     End Sub
 
     <Fact>

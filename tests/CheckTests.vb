@@ -74,9 +74,9 @@ Public Class CheckTests
 
     ''' <summary>
     ''' 依 EnvelopProcess.CreateElecEnve 的樣式(SHA256)做一個電子封裝檔 &lt;文號&gt;O.XML 與其一個影像檔，
-    ''' 以拋棄式憑證簽章；extra 放進詮釋資料/案件(簽章前)。
+    ''' 以拋棄式憑證簽章；extra 放進詮釋資料/案件(簽章前)；withSignTime 為 False 時不加加簽時間。
     ''' </summary>
-    Private Function WritePackage(dir As String, docNo As String, Optional extra As String = "") As String
+    Private Function WritePackage(dir As String, docNo As String, Optional extra As String = "", Optional withSignTime As Boolean = True) As String
         Directory.CreateDirectory(dir)
         Dim tif As String = docNo & "01.TIF"
         File.WriteAllBytes(Path.Combine(dir, tif), Encoding.ASCII.GetBytes("II*" & docNo))
@@ -90,9 +90,9 @@ Public Class CheckTests
             "<Reference URI=""" & tif & """><DigestMethod Algorithm=""" & digestMethod & """/><DigestValue>" &
             Convert.ToBase64String(SHA256.Create().ComputeHash(File.ReadAllBytes(Path.Combine(dir, tif)))) & "</DigestValue></Reference>" &
             "<Reference URI=""#Wrap""><DigestMethod Algorithm=""" & digestMethod & """/><DigestValue/></Reference>" &
-            "<Reference URI=""#SignTime""><DigestMethod Algorithm=""" & digestMethod & """/><DigestValue/></Reference>" &
+            If(withSignTime, "<Reference URI=""#SignTime""><DigestMethod Algorithm=""" & digestMethod & """/><DigestValue/></Reference>", "") &
             "</SignedInfo><SignatureValue/><KeyInfo><X509Data><X509Certificate>" & Convert.ToBase64String(_ca.Signer.RawData) &
-            "</X509Certificate></X509Data></KeyInfo></Signature><加簽時間 Id=""SignTime"">" & signTime & "</加簽時間></封裝檔電子簽章>" &
+            "</X509Certificate></X509Data></KeyInfo></Signature>" & If(withSignTime, "<加簽時間 Id=""SignTime"">" & signTime & "</加簽時間>", "") & "</封裝檔電子簽章>" &
             "<封裝檔內容 Id=""Wrap""><封裝檔資訊>電子影音檔案</封裝檔資訊><詮釋資料><案件><年度號>113</年度號><分類號>0101</分類號>" &
             "<案次號>1</案次號><卷次號>1</卷次號><目次號>1</目次號><案由>測試案由</案由>" & extra & "</案件></詮釋資料>" &
             "<電子影音檔案 文號=""" & docNo & """><歸檔掃描影像 群組數=""1"" 總頁數=""1""><頁面群組 頁數=""1"" 檔案數=""1"" 群組名稱=""本文"" 群組型別=""本文"">" &
@@ -101,7 +101,7 @@ Public Class CheckTests
         Dim root As XmlElement = doc.DocumentElement
         Dim signedInfo As XmlNode = root.SelectSingleNode("封裝檔電子簽章/Signature/SignedInfo")
         signedInfo.SelectSingleNode("Reference[@URI='#Wrap']/DigestValue").InnerText = Convert.ToBase64String(SHA256.Create().ComputeHash(C14N(root.SelectSingleNode("封裝檔內容"))))
-        signedInfo.SelectSingleNode("Reference[@URI='#SignTime']/DigestValue").InnerText = Convert.ToBase64String(SHA256.Create().ComputeHash(C14N(root.SelectSingleNode("封裝檔電子簽章/加簽時間"))))
+        If withSignTime Then signedInfo.SelectSingleNode("Reference[@URI='#SignTime']/DigestValue").InnerText = Convert.ToBase64String(SHA256.Create().ComputeHash(C14N(root.SelectSingleNode("封裝檔電子簽章/加簽時間"))))
         root.SelectSingleNode("封裝檔電子簽章/Signature/SignatureValue").InnerText = Convert.ToBase64String(_ca.SignerKey.SignData(C14N(signedInfo), "SHA256"))
         Dim pkg As String = Path.Combine(dir, docNo & "O.XML")
         doc.Save(pkg)
@@ -194,6 +194,21 @@ Public Class CheckTests
         Finally
             RestoreStandardWhiteList()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub PackageWithoutSigningTimeHasNoSigningTimeError()
+        Dim pkg As String = WritePackage(NewTempDir(), "A0008", withSignTime:=False)
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+            CheckPath(form, pkg, False)
+            Assert.DoesNotContain("簽章時間", PanelText(form, "panelCert"))
+        End Using
+        ' 沒有加簽時間(1900/1/1)不算時戳錯誤
+        Dim xf As New XMLFile(pkg, False, False)
+        Assert.Equal(0, xf.xMLFile驗證結果 And EnumModule.XMLFile驗證結果.時戳錯誤)
+        Assert.DoesNotContain("簽章時間不在憑證有效期限內", xf.簽章錯誤元素ID集合.Cast(Of String))
     End Sub
 
     <Fact>

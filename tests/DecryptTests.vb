@@ -135,4 +135,15 @@ Public Class DecryptTests
         Assert.Empty(pinAsked)
         Assert.Empty(Directory.GetFileSystemEntries(dest))
     End Sub
+
+    <Fact>
+    Public Sub MediaFileThatIsNotXmlShowsDecryptionFailure()
+        Dim bad As String = Path.Combine(NewTempDir(), "MEDIA_ENVE.XML")
+        File.WriteAllText(bad, "not xml")
+        Dim seen As New List(Of String)
+
+        Decrypt(bad, NewTempDir(), seen)
+
+        Assert.StartsWith("解密失敗：", Assert.Single(seen))
+    End Sub
 End Class
