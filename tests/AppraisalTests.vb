@@ -93,6 +93,8 @@ Public Class AppraisalTests
             Assert.Contains("<SPAN itemprop=""檔案名稱"">" & f & "</SPAN>", detail)
         Next
         Assert.DoesNotContain("d.pdf", detail)
+        ' 檔案保存年限表沒有多出的空列
+        Assert.DoesNotContain("<TR />", report)
     End Sub
 
     <Fact>
@@ -147,6 +149,34 @@ Public Class AppraisalTests
             Assert.Equal(4, drawn(False, False, "9"))
             Assert.Equal(2, drawn(False, True, "30"))
             Assert.Equal(3, drawn(True, False, "1"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' 依年度分組每年抽 1 件：路徑含逗號，文號順序中年度交錯(110、111、110)；
+    ''' 鑑定時的自動抽樣與「抽樣」按鈕都抽 2 件。
+    ''' </summary>
+    <Fact>
+    Public Sub Sampling_PerYear_PathWithACommaAndInterleavedYears()
+        Dim org As String = Path.Combine(NewTempDir(), "a,b")
+        WritePackage(Path.Combine(org, "110=0101=1"), "DOC201", "110", "1100101", "10", "a.pdf", False)
+        WritePackage(Path.Combine(org, "111=0101=1"), "DOC202", "111", "1110101", "10", "b.pdf", False)
+        WritePackage(Path.Combine(org, "110=0101=2"), "DOC203", "110", "1100201", "10", "c.pdf", False)
+        Dim outDir As String = NewTempDir()
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+            Click(Find(Of Label)(form, "lblMenu2"))
+            Find(Of RadioButton)(form, "rbGroup1").Checked = True
+            Find(Of TextBox)(form, "txNum1").Text = "1"
+            Appraise(form, org, outDir)
+            Assert.Contains("<SPAN itemprop=""抽樣數"">2</SPAN>", ReportText(outDir, "技術鑑定報告"))
+
+            Answering(Sub() Click(Find(Of Label)(form, "lblSubMenu2_3")), DialogResult.Yes)
+            Find(Of RadioButton)(form, "rbGroup1").Checked = True
+            Find(Of TextBox)(form, "txNum1").Text = "1"
+            Answering(Sub() Click(Find(Of Button)(form, "btnSampling")), DialogResult.Yes)
+            Assert.Equal(2, CType(Find(Of DataGrid)(form, "dgSample").DataSource, DataTable).Rows.Count)
         End Using
     End Sub
 
@@ -223,6 +253,23 @@ Public Class AppraisalTests
         End Try
     End Sub
 
+    ''' <summary>沒有 ddlSet.xml 時開啟設定畫面，按「確認」仍關閉畫面。</summary>
+    <Fact>
+    Public Sub SetFormWithoutItsFile_ClosesOnSave()
+        Dim ddl As String = Path.Combine(Application.StartupPath, "ddlSet.xml")
+        Dim keep As Byte() = File.ReadAllBytes(ddl)
+        File.Delete(ddl)
+        Try
+            Using f As New SetForm()
+                Answering(Sub() f.Show(), DialogResult.OK)
+                Click(Find(Of Button)(f, "btSave"))
+                Assert.False(f.Visible)
+            End Using
+        Finally
+            File.WriteAllBytes(ddl, keep)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub J14_HistoryRowsAndQueryByPlanNumber_RecreateTheReport()
         Dim historyFile As String = Path.Combine(Application.StartupPath, "HistoryDT.xml")
@@ -233,7 +280,8 @@ Public Class AppraisalTests
                 form.Show()
                 Application.DoEvents()
                 Click(Find(Of Label)(form, "lblMenu2"))
-                ' On the 歷程紀錄 tab: two history rows, the first deleted again, the rest saved.
+                ' On the 歷程紀錄 tab: two history rows; in the grid sorted by plan number (descending)
+                ' H-1 is deleted again, the rest saved.
                 Find(Of TabControl)(form, "tabControl1").SelectedTab = Find(Of TabPage)(form, "tabPage2")
                 Find(Of ComboBox)(form, "cmbHistoryItem").Text = "清查"
                 Find(Of TextBox)(form, "txtHistoryDate").Text = "1150101"
@@ -245,7 +293,8 @@ Public Class AppraisalTests
                     Find(Of TextBox)(form, "txtHistoryPlanNo").Text = planNo
                     Click(Find(Of Button)(form, "btnHistoryAdd"))
                 Next
-                Find(Of DataGrid)(form, "dg1").CurrentRowIndex = 0
+                CType(Find(Of DataGrid)(form, "dg1").DataSource, DataTable).DefaultView.Sort = "HistoryPlanNo DESC"
+                Find(Of DataGrid)(form, "dg1").CurrentRowIndex = 1
                 Click(Find(Of Button)(form, "btnHistoryDelete"))
                 Click(Find(Of Button)(form, "btnHistorySave"))
                 Assert.Equal({"H-2"}, XDocument.Load(historyFile).Root.Elements("DT").Select(Function(x) x.Element("HistoryPlanNo").Value))
@@ -268,6 +317,8 @@ Public Class AppraisalTests
             Assert.Contains("公文文號(檔名):DOC104---&gt;", report)
             Assert.Contains("<SPAN itemprop=""執行批號"">H-2</SPAN>", report)
             Assert.DoesNotContain("H-1", report)
+            ' 檢核結果表的範本空列已移除
+            Assert.DoesNotMatch("<SPAN itemprop=""檢核項目"">\s*</SPAN>", report)
         Finally
             File.Delete(historyFile)
         End Try

@@ -197,6 +197,17 @@ Public Class ReportAndLogTests
         End Using
     End Sub
 
+    ''' <summary>A folder without any xml file: the check ends with zero counts.</summary>
+    <Fact>
+    Public Sub TransferCheckOfAFolderWithoutXmlFilesGivesZeroCounts()
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+            CheckTransferTree(form, TempDir())
+            Assert.Equal("受檢數量：0，錯誤數量：0", Find(Of Label)(form, "LblTransferEnvelopeCount").Text)
+        End Using
+    End Sub
+
     Private Function TempDir() As String
         _dirs.Add(NewTempDir())
         Return _dirs.Last()
