@@ -99,6 +99,7 @@ Public Class BrowseTests
             Assert.True(Find(Of Panel)(form, "PanelComments").Visible)
             Dim grid As DataGridView = Find(Of DataGridView)(form, "DataGridView1")
             Assert.Equal("擬如擬", grid.Rows(0).Cells("簽核意見").Value)
+            Assert.Contains(steps.Nodes(0).Nodes.Cast(Of TreeNode)(), Function(n) n.Text = "文稿")
 
             steps.SelectedNode = NodeNamed(steps, "文書本文檔(DI)")
             Assert.True(Find(Of Panel)(form, "PanelPDFView").Visible)
@@ -106,6 +107,9 @@ Public Class BrowseTests
             Dim pdf As String = Find(Of PDFView.PDFViewer)(form, "PdfViewer1").FileName
             Assert.EndsWith(Path.GetFileName(dir) & "_di.pdf", pdf)
             Assert.True(File.Exists(pdf))
+
+            steps.SelectedNode = steps.Nodes(1)
+            Assert.Contains(steps.Nodes(1).Nodes.Cast(Of TreeNode)(), Function(n) n.Text = "簽核文稿")
         End Using
     End Sub
 
@@ -127,21 +131,24 @@ Public Class BrowseTests
         Dim di As String = Path.GetFileName(dir) & ".di"
         WriteTiff(Path.Combine(dir, "pages.tif"), dpi, 40, 200, 120)
         File.WriteAllText(Path.Combine(dir, di), "<?xml version=""1.0"" encoding=""UTF-8""?><!DOCTYPE 函 SYSTEM ""99_di_utf8.dtd""><函><發文機關>測試機關</發文機關><受文者>測試單位</受文者><發文日期>1100824</發文日期><發文字號>測字第1號</發文字號><主旨>瀏覽測試</主旨></函>", Encoding.UTF8)
-        Dim xml As String = Path.Combine(dir, "package.xml")
-        File.WriteAllText(xml,
-            "<?xml version=""1.0"" encoding=""UTF-8""?>" &
-            "<!DOCTYPE 電子封裝檔 SYSTEM ""104_erencaps_utf8.dtd"">" &
-            "<電子封裝檔><封裝檔內容><封裝檔資訊>電子檔案</封裝檔資訊><電子檔案><線上簽核><線上簽核資訊><簽核點定義><Object>" &
-            "<異動資訊><簽核人員><姓名>王小明</姓名><角色>承辦人</角色></簽核人員><簽核意見>擬如擬</簽核意見></異動資訊>" &
+        ' 文稿的文件夾識別碼等於簽核文稿的文稿序號；第二個簽核點同一文稿序號、沒有異動資訊
+        Dim change As String = "<異動資訊><簽核人員><姓名>王小明</姓名><角色>承辦人</角色></簽核人員><簽核意見>擬如擬</簽核意見></異動資訊>"
+        Dim point As String = "<簽核點定義><Object>" & change &
             "<簽核資訊><簽核文件夾>" &
             "<簽核文稿 文件夾識別碼=""F1"" 文稿序號=""1""><頁面清單><頁面 影像檔序號=""1"" 文件夾識別碼=""P1""/></頁面清單></簽核文稿>" &
-            "<簽核文稿清單><文稿 原始檔序號=""2""/></簽核文稿清單>" &
+            "<簽核文稿清單><文稿 原始檔序號=""2"" 文件夾識別碼=""1""><頁面清單><頁面 影像檔序號=""1"" 原始檔序號=""1""/></頁面清單></文稿></簽核文稿清單>" &
             "</簽核文件夾></簽核資訊>" &
             "<簽核物件 物件識別碼=""P1""><物件類型>貼式文字意見</物件類型><文字內容>請補充</文字內容><位置 X=""0"" Y=""0""/></簽核物件>" &
             "<檔案清單>" &
             "<電子檔案資訊 序號=""1"" 原始檔序號=""1""><檔案名稱>pages.tif</檔案名稱><檔案格式>TIF</檔案格式></電子檔案資訊>" &
             "<電子檔案資訊 序號=""2"" 原始檔序號=""2""><檔案名稱>" & di & "</檔案名稱><檔案格式>DI</檔案格式></電子檔案資訊>" &
-            "</檔案清單></Object></簽核點定義></線上簽核資訊></線上簽核></電子檔案></封裝檔內容></電子封裝檔>", Encoding.UTF8)
+            "</檔案清單></Object></簽核點定義>"
+        Dim xml As String = Path.Combine(dir, "package.xml")
+        File.WriteAllText(xml,
+            "<?xml version=""1.0"" encoding=""UTF-8""?>" &
+            "<!DOCTYPE 電子封裝檔 SYSTEM ""104_erencaps_utf8.dtd"">" &
+            "<電子封裝檔><封裝檔內容><封裝檔資訊>電子檔案</封裝檔資訊><電子檔案><線上簽核><線上簽核資訊>" & point & point.Replace(change, "") &
+            "</線上簽核資訊></線上簽核></電子檔案></封裝檔內容></電子封裝檔>", Encoding.UTF8)
 
         form.Show()
         Application.DoEvents()

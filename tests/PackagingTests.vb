@@ -80,6 +80,20 @@ Public Class PackagingTests
         Return Directory.GetFiles(Path.Combine(dir, "out"), "*O.XML", SearchOption.AllDirectories)
     End Function
 
+    ''' <summary>開啟主視窗的封裝畫面(案卷與案件分離)，填入機關與 dir 下的各路徑</summary>
+    Private Shared Sub FillPackagingScreen(form As frmDetailScreen, dir As String)
+        form.Show()
+        Click(Find(Of Label)(form, "lblMenu3"))
+        Click(Find(Of Label)(form, "lblSubMenu3_1"))
+        Find(Of TextBox)(form, "txtOrgNo").Text = "A12345678"
+        Find(Of TextBox)(form, "txtOrgName").Text = "測試機關"
+        Find(Of TextBox)(form, "txtMetaDataCasePath").Text = Path.Combine(dir, "case.xml")
+        Find(Of TextBox)(form, "txtMetaDataDocPath").Text = Path.Combine(dir, "doc.xml")
+        Find(Of TextBox)(form, "txtDigitFilePath").Text = Path.Combine(dir, "img")
+        Find(Of TextBox)(form, "txtEnvelopOutputPath").Text = Path.Combine(dir, "out")
+        Find(Of TextBox)(form, "txtLogPath").Text = dir
+    End Sub
+
     <Fact>
     Public Sub CommandLinePackagesAndTheCheckFindsNoError()
         Dim dir As String = NewTempDir()
@@ -188,6 +202,41 @@ Public Class PackagingTests
     End Sub
 
     <Fact>
+    Public Sub CasesAreMadeFromTheDocumentsWhenTheCaseTableIsEmpty()
+        Dim dir As String = NewTempDir()
+        WriteXmlMetadata(dir)
+        ' 案卷表沒有資料列，案卷由案件(含案名)產生；案卷 2 的案件在卷次 2
+        File.WriteAllText(Path.Combine(dir, "case.xml"), "<ROWSET></ROWSET>")
+        Dim doc As String = Path.Combine(dir, "doc.xml")
+        File.WriteAllText(doc, File.ReadAllText(doc).Replace("</目次號>", "</目次號><案名>測試案</案名>").Replace("<案次號>2</案次號><卷次號>1<", "<案次號>2</案次號><卷次號>2<"))
+        WriteImages(Path.Combine(dir, "img"), Function(i) Docs(i, 2))
+
+        RunProgram("3", Settings(dir, "600"), dir, "0000")
+
+        Assert.Equal(5, Packages(dir).Length)
+        Dim meta As New Xml.XmlDocument With {.XmlResolver = Nothing}
+        meta.Load(Directory.GetFiles(Path.Combine(dir, "out"), "MetaData.XML", SearchOption.AllDirectories).Single())
+        ' 每個案卷的數量只算自己的卷
+        Assert.Equal({"1", "1"}, meta.SelectNodes("//案卷/數量").Cast(Of Xml.XmlNode).Select(Function(n) n.InnerText))
+    End Sub
+
+    <Fact>
+    Public Sub MalformedCaseMetadataIsReportedBeforePackaging()
+        Dim dir As String = NewTempDir()
+        WriteXmlMetadata(dir)
+        ' 案卷詮釋資料不是合式的 XML：封裝前的檢核以訊息告知，不中斷
+        File.WriteAllText(Path.Combine(dir, "case.xml"), "<ROWSET><案卷>")
+        Directory.CreateDirectory(Path.Combine(dir, "img"))
+        Using form As New frmDetailScreen()
+            FillPackagingScreen(form, dir)
+
+            Dim messages As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnStartEnvelop")))
+
+            Assert.Contains("詮釋資料(案卷)格式錯誤", messages.Single())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MissingRequiredFieldIsAskedForTheAnswerIsPackagedAndTheLogOpens()
         Dim dir As String = NewTempDir()
         WriteXmlMetadata(dir, 1)
@@ -215,16 +264,7 @@ Public Class PackagingTests
                 Next
             End Sub
         Using form As New frmDetailScreen()
-            form.Show()
-            Click(Find(Of Label)(form, "lblMenu3"))
-            Click(Find(Of Label)(form, "lblSubMenu3_1"))
-            Find(Of TextBox)(form, "txtOrgNo").Text = "A12345678"
-            Find(Of TextBox)(form, "txtOrgName").Text = "測試機關"
-            Find(Of TextBox)(form, "txtMetaDataCasePath").Text = Path.Combine(dir, "case.xml")
-            Find(Of TextBox)(form, "txtMetaDataDocPath").Text = Path.Combine(dir, "doc.xml")
-            Find(Of TextBox)(form, "txtDigitFilePath").Text = Path.Combine(dir, "img")
-            Find(Of TextBox)(form, "txtEnvelopOutputPath").Text = Path.Combine(dir, "out")
-            Find(Of TextBox)(form, "txtLogPath").Text = dir
+            FillPackagingScreen(form, dir)
             ' 測試程式帶參數執行時，程式把它們當成自己的命令列，PIN 碼便取自命令列模式 3 設定的 password
             GetType(frmDetailScreen).GetField("password", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(form, "0000")
             Find(Of RadioButton)(form, "rbSha1").Checked = True
