@@ -257,7 +257,6 @@ Partial Public Class frmDetailScreen
                     Next
                     arrAttError.Clear()
                 Next
-                spanTable.RemoveChild(spanTR)
             Else
                 ' arrDocs, arrFiles, arrItems, arrDescs and arrFileNos are read with the same
                 ' index and must have the same length.
@@ -335,9 +334,9 @@ Partial Public Class frmDetailScreen
                 Next
                 ' A failed insert is told once, after all rows are added.
                 If insertError <> "" Then ShowErrMsg("寫入檢核結果時發生異常-" & insertError)
-                ' The template row is removed on both paths.
-                spanTable.RemoveChild(spanTR)
             End If
+            ' The template row is removed on both paths.
+            spanTable.RemoveChild(spanTR)
             m_Ds.Tables.Add(dataT)
             ' The filter is reset so EnvelopeDT's view is not left restricted to the last
             ' document.
