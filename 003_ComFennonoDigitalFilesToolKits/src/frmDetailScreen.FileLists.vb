@@ -457,7 +457,7 @@ Partial Public Class frmDetailScreen
         For s = 0 To ss.Count - 1
             ' The path is put inside single quotes in a filter expression, so any single quote in
             ' it is doubled.
-            EnvelopeDT.DefaultView.RowFilter = "FilePath = '" & ss(s).ToString.Replace("'", "''") & "'"
+            EnvelopeDT.DefaultView.RowFilter = "FilePath = '" & EscapeQuote(ss(s)) & "'"
             If EnvelopeDT.DefaultView.Count > 0 Then
                 dr = SamplingDT.NewRow
                 ' An empty DocNo is replaced by the package's file name so the grid column is
