@@ -726,7 +726,6 @@ Partial Public Class XMLFile
                                 Else
                                     shaStr = Convert.ToBase64String(sha1CSP.ComputeHash(s))
                                 End If
-                                s.Close()
                                 ' The comparison is exact and case-sensitive on the Base64 text.
                                 ' Surrounding whitespace in DigestValue makes it fail.
                                 If shaStr <> tn.InnerText Then
@@ -739,7 +738,7 @@ Partial Public Class XMLFile
                                 End If
                             End If
                         Finally
-                                s.Close()
+                            s.Close()
                         End Try
                     Else
                         ' A Nothing stream counts as a hash error. For
