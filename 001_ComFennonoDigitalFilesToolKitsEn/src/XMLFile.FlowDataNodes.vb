@@ -11,9 +11,9 @@ Partial Public Class XMLFile
 
         Dim ht As New Hashtable
         Dim htFid As New Hashtable
-        ' ht maps 文稿序號 to image nodes for 簽核文稿 and 來文內容, and htFid maps 文件夾識別碼 to image nodes for 文稿. htDi maps
-        ' XmlNode references to DI and paper nodes, so pages and attachments find their tree
-        ' parent through ParentNode.
+        ' ht maps 文稿序號 to image nodes for 簽核文稿 and 來文內容, and htFid maps 文件夾識別碼 to
+        ' image nodes for 文稿. htDi maps XmlNode references to DI and paper nodes, so pages and
+        ' attachments find their tree parent through ParentNode.
         Dim htDi As New Hashtable
 
         Dim sn As SignNode = fdn.signNode
