@@ -388,6 +388,7 @@ Public Class EnvelopProcess
                                     ws.Write(dataInByte, 0, rl)
                                 End While
                             Catch excSafe As Exception
+                                Throw
                             Finally
                                 cs.Close()
                                 fs.Close()
@@ -885,7 +886,7 @@ Public Class EnvelopProcess
             '(2) 計算加簽時間電子簽章值的<加簽時間>標籤文件雜湊值。
             If media_Enve_XMLDoc.DocumentElement.SelectSingleNode("//加簽時間") IsNot Nothing Then
                 xml_I_CFR = u.GetCanonicalXML(media_Enve_XMLDoc.DocumentElement.SelectSingleNode("//加簽時間").OuterXml)
-                D_SignTimeHeadValue = u.GetStrHash(xml_I_CFR, Me.D_256_Algorithm)
+                D_SignTimeHeadValue = u.GetStrHash(xml_I_CFR, IIf(isSha1, Me.D_Algorithm, Me.D_256_Algorithm))
             End If
 
             elec_nodelist = media_Enve_XMLDoc.GetElementsByTagName("Reference")
@@ -951,6 +952,7 @@ Public Class EnvelopProcess
             End While
         Catch excSafe As Exception
             '例外處理
+            Throw
         Finally
             cs.Close()
             fs.Close()
@@ -1419,6 +1421,7 @@ Public Class EnvelopProcess
                 Return retSignValue
             Catch ex As Exception
                 MessageBox.Show(ex.Message)
+                Throw
             End Try
 
         End If
