@@ -233,6 +233,7 @@ Public Class XmlValidator
             settings.ValidationType = vt
             AddHandler settings.ValidationEventHandler, AddressOf ValidationCallBack
             ErrorAl.Clear()
+            m_success = True
             Dim reader As XmlReader = XmlReader.Create(filename, settings)
             'Read the XML.
             Do While reader.Read()
@@ -241,6 +242,7 @@ Public Class XmlValidator
         Catch ex As Exception
 
             ErrorAl.Add("Validation Error:" & ex.Message)
+            If TypeOf ex Is XmlException Then m_success = False
         End Try
     End Sub
 
@@ -549,13 +551,14 @@ Public Class PageDataNode
         _imagePath = imagePath
         Dim fi As New FileInfo(imagePath)
         If fi.Extension.ToString.ToLower.Equals(".tif") Then
-            Dim myImage = Image.FromFile(imagePath)
-            Dim myGuid = myImage.FrameDimensionsList(0)
-            Dim myFrameDimension = New FrameDimension(myGuid)
-            Dim numberOfPages = myImage.GetFrameCount(myFrameDimension)
-            If numberOfPages > 1 Then
-                _oneFileMutiPageCount = numberOfPages
-            End If
+            Using myImage = Image.FromFile(imagePath)
+                Dim myGuid = myImage.FrameDimensionsList(0)
+                Dim myFrameDimension = New FrameDimension(myGuid)
+                Dim numberOfPages = myImage.GetFrameCount(myFrameDimension)
+                If numberOfPages > 1 Then
+                    _oneFileMutiPageCount = numberOfPages
+                End If
+            End Using
         End If
     End Sub
     Public ReadOnly Property imagePath As String

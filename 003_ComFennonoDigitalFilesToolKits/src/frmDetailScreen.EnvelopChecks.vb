@@ -131,7 +131,7 @@ Partial Public Class frmDetailScreen
                         ' not fetched while loading.
                         xd.XmlResolver = Nothing
                         Try
-                            xd.Load(strMetaDataCasePath)
+                            If baseXmlValidator.Success Then xd.Load(strMetaDataCasePath)
                         Catch ex As XmlException
                             strCheckErrMsgResult &= "詮釋資料(案卷)格式錯誤：" & ex.Message & Chr(10)
                             log.AddLog("詮釋資料格式錯誤：" & ex.Message)
@@ -165,7 +165,7 @@ Partial Public Class frmDetailScreen
                         Dim xd As XmlDocument = New XmlDocument
                         xd.XmlResolver = Nothing
                         Try
-                            xd.Load(strMetaDataDocPath)
+                            If baseXmlValidator.Success Then xd.Load(strMetaDataDocPath)
                         Catch ex As XmlException
                             strCheckErrMsgResult &= "詮釋資料(案件)格式錯誤：" & ex.Message & Chr(10)
                             log.AddLog("詮釋資料格式錯誤：" & ex.Message)
