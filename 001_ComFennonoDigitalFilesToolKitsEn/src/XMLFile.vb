@@ -148,7 +148,7 @@ Partial Public Class XMLFile
                                     End If
                                     If (Params(i).Contains("=")) Then
                                         Dim no1() As String = Params(i).Split("=")
-                                        Dim no2() As String = Params(i + 1).Split("=")
+                                        Dim no2() As String = If(i + 1 < Params.Length, Params(i + 1), "").Split("=")
                                         If (no1.Length = 3 And no2.Length = 5) Then
                                             Exit For
                                         End If
@@ -466,6 +466,8 @@ Partial Public Class XMLFile
                             _xmlDocument.Load(xr)
                         Catch ex As System.IO.FileNotFoundException
                             _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.其他錯誤
+                        Catch ex As XmlException
+                            _xMLFile驗證結果 = _xMLFile驗證結果 Or EnumModule.XMLFile驗證結果.其他錯誤
                         Finally
                             xr.Close()
                         End Try
@@ -642,7 +644,7 @@ Partial Public Class XMLFile
                                 Exit For
                             End If
                             Dim _CoSignId As String = _crs(i).SignNode.Attributes("URI").Value
-                            Dim _CoSignIdB As String = "#" & _crs(i).SignNode.Attributes("Id").Value
+                            Dim _CoSignIdB As String = "#" & _crs(i).SignNode.Attributes("Id")?.Value
 
                             If _CoSignId = _CertId Or _CoSignIdB = _CertId Then
                                 '相同的URI或是Id代表是相關的臨時憑證補簽記錄
