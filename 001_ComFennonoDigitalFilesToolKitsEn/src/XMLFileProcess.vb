@@ -328,7 +328,7 @@ Public Class XMLFileProcess
             SrcStr &= "<ROWSET>" & vbNewLine
             SrcStr &= "<案卷>" & vbNewLine
             ' The 案卷 tags are always written, whether or not argCaseDr is set.
-            ' Text is concatenated without XML escaping.
+            ' Element text is escaped; 代碼 attribute values are written as given.
             If Not argCaseDr Is Nothing Then
                 For Each TmpDc As DataColumn In argCaseCols
                     pb = CreateAtt4Tag(TmpDc.ColumnName, argCaseDr(TmpDc.ColumnName).ToString)
@@ -355,7 +355,7 @@ Public Class XMLFileProcess
                         ' attachment row gets media 代碼 "1" and unit 頁.
                         pb = vbTab & vbTab & "<附件紀錄>"
                         For i As Integer = 0 To argSlaveFileInfoDT.DefaultView.Count - 1
-                            pb += vbTab & vbTab & vbTab & "<附件名稱>" & argSlaveFileInfoDT.DefaultView(i)("AttFileName") & "</附件名稱>" & vbNewLine
+                            pb += vbTab & vbTab & vbTab & "<附件名稱>" & System.Security.SecurityElement.Escape(argSlaveFileInfoDT.DefaultView(i)("AttFileName").ToString) & "</附件名稱>" & vbNewLine
                             pb &= vbTab & vbTab & vbTab & "<媒體型式 代碼=""1"" />" & vbNewLine
                             pb += vbTab & vbTab & vbTab & "<附件數量>" & argSlaveFileInfoDT.DefaultView(i)("AttFileNumber") & "</附件數量>" & vbNewLine
                             pb &= vbTab & vbTab & vbTab & "<附件單位>頁</附件單位>" & vbNewLine
@@ -388,7 +388,7 @@ Public Class XMLFileProcess
             Case "本別", "密等", "應用限制"
                 retStr = vbTab & vbTab & "<" & TagName & " 代碼=""" & argValue & """/>"
             Case "計量單位", "數量"
-                retStr = vbTab & vbTab & "<" & TagName & " NUM = ""1"">" & argValue & "</" & TagName & ">"
+                retStr = vbTab & vbTab & "<" & TagName & " NUM = ""1"">" & System.Security.SecurityElement.Escape(argValue) & "</" & TagName & ">"
             Case "文別"
                 retStr = vbTab & vbTab & "<" & TagName & ">"
                 Dim tmpStr As String = argValue
@@ -410,7 +410,8 @@ Public Class XMLFileProcess
                 End If
                 retStr += "</" & TagName & ">"
             Case Else
-                retStr = vbTab & vbTab & "<" & TagName & ">" & argValue & "</" & TagName & ">"
+                ' 主題 may hold markup (see ReadXmlNode), so it is written as given.
+                retStr = vbTab & vbTab & "<" & TagName & ">" & If(TagName = "主題", argValue, System.Security.SecurityElement.Escape(argValue)) & "</" & TagName & ">"
         End Select
         Return retStr
     End Function
@@ -690,7 +691,7 @@ Public Class XMLFileProcess
             Case "本別", "密等", "應用限制", "媒體型式"
                 retStr = vbTab & vbTab & "<" & TagName & " 代碼=""" & argValue & """/>"
             Case "計量單位", "數量"
-                retStr = vbTab & vbTab & "<" & TagName & " NUM = ""1"">" & argValue & "" & "</" & TagName & ">"
+                retStr = vbTab & vbTab & "<" & TagName & " NUM = ""1"">" & System.Security.SecurityElement.Escape(argValue) & "" & "</" & TagName & ">"
             Case "主題"
                 retStr = vbTab & vbTab & "<" & TagName & ">" & vbNewLine
                 retStr += vbTab & vbTab & vbTab & "<其他>" & argValue & "</其他>" & vbNewLine
@@ -712,7 +713,7 @@ Public Class XMLFileProcess
                 End If
                 retStr += "</" & TagName & ">"
             Case Else
-                retStr = vbTab & vbTab & "<" & TagName & ">" & argValue & "</" & TagName & ">"
+                retStr = vbTab & vbTab & "<" & TagName & ">" & System.Security.SecurityElement.Escape(argValue) & "</" & TagName & ">"
         End Select
         Return retStr
     End Function
