@@ -239,10 +239,10 @@ Partial Public Class frmDetailScreen
 
                             Dim dirName As New FileInfo(path)
 
-                            ' Only a value equal to Directory alone sends the path to
-                            ' checkDirectory. Everything else goes down the file branch, and
-                            ' pathVeried drops it there if no such file exists.
-                            If dirName.Attributes = FileAttributes.Directory Then
+                            ' A path with the Directory attribute, whatever other attributes it
+                            ' has, goes to checkDirectory. Everything else goes down the file
+                            ' branch, and pathVeried drops it there if no such file exists.
+                            If (dirName.Attributes And FileAttributes.Directory) = FileAttributes.Directory Then
                                 isFile = False
                             End If
 
@@ -351,6 +351,7 @@ Partial Public Class frmDetailScreen
                 If Not pathVeried(My.Application.CommandLineArgs(1), False) Or Not pathVeried(My.Application.CommandLineArgs(2), False) Then
                     MessageBox.Show("資料夾不存在")
                     Me.Close()
+                    Return
                 End If
 
                 txInPath.Text = My.Application.CommandLineArgs(1)
@@ -370,6 +371,7 @@ Partial Public Class frmDetailScreen
             If Not pathVeried(My.Application.CommandLineArgs(1), True) Or Not pathVeried(My.Application.CommandLineArgs(2), False) Then
                 MessageBox.Show("檔案或資料夾不存在")
                 Me.Close()
+                Return
             End If
 
             Try
@@ -596,7 +598,7 @@ Partial Public Class frmDetailScreen
                 ' Besides validating, mode "2B" fills the input and output boxes. A folder source
                 ' goes to txInPath, and a file source must be .XML and goes to txInXMLPath.
                 dirName = New FileInfo(sourceFilePath)
-                If dirName.Attributes = FileAttributes.Directory Then
+                If (dirName.Attributes And FileAttributes.Directory) = FileAttributes.Directory Then
                     FileIsOK = False
                     txInPath.Text = My.Application.CommandLineArgs(1)
                 Else
