@@ -183,7 +183,7 @@ Partial Public Class frmDetailScreen
         ' Without a prompt, only the Import state runs validation. Any other state needs the user
         ' to confirm a rerun.
         If Me.RunningState = EnumModule.VerifyState.Step1 OrElse (MsgBox("是否重新進行電子檔案封裝檔有效性檢查？", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = MsgBoxResult.Yes) Then
-            lblSubMenu2_3.Enabled = True
+            lblSubMenu2_3.Enabled = False
             Call SetPdesYearInfo()
             If VerifyDocValidation(EnvelopeDT, verifyLib) = True Then
                 lblSubMenu2_3.Enabled = True
