@@ -45,11 +45,12 @@ Partial Public Class frmDetailScreen
         Try
             Dim start_time As DateTime = DateTime.Now
             If Not _currPageNode Is Nothing Then
-                Dim new_img As Drawing.Image = Drawing.Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
-                ' _currPage is 1-based, while frames are 0-based, hence "_currPage - 1". The other
-                ' branch passes the already incremented 1-based value to makeImage.
-                _currPage += 1
-                _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Drawing.Bitmap)
+                Using new_img As Drawing.Image = Drawing.Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
+                    ' _currPage is 1-based, while frames are 0-based, hence "_currPage - 1". The
+                    ' other branch passes the already incremented 1-based value to makeImage.
+                    _currPage += 1
+                    _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Drawing.Bitmap)
+                End Using
             Else
                 _currImage = _currImageNode.xmlFile.makeImage(_currImageNode, Interlocked.Increment(_currPage))
             End If
@@ -82,9 +83,10 @@ Partial Public Class frmDetailScreen
         If _currPage <= 1 Then Return
         Try
             If Not _currPageNode Is Nothing Then
-                Dim new_img As Image = Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
-                _currPage -= 1
-                _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Bitmap)
+                Using new_img As Image = Image.FromFile(_currPageNode.imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
+                    _currPage -= 1
+                    _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Bitmap)
+                End Using
             Else
                 _currImage = _currImageNode.xmlFile.makeImage(_currImageNode, Interlocked.Decrement(_currPage))
             End If
@@ -158,13 +160,16 @@ Partial Public Class frmDetailScreen
 
     Private Sub buttonPageFit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonPageFit.Click
         ' The zoom fits the image height to the viewer minus 10 pixels. Example: a viewer 810 high
-        ' and an image 1600 high give 800 * 100 / 1600 = 50. A current image is required.
+        ' and an image 1600 high give 800 * 100 / 1600 = 50. Without a current image nothing
+        ' changes.
+        If _currImage Is Nothing Then Return
         _currRatio = CInt((picViewer.Height - 10) * 100 / _currImage.Height)
         showThumbnailImage()
     End Sub
 
     Private Sub buttonPageHalf_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonPageHalf.Click
         ' This gives twice the fit ratio. The same numbers give 100.
+        If _currImage Is Nothing Then Return
         _currRatio = CInt((picViewer.Height - 10) * 200 / _currImage.Height)
         showThumbnailImage()
     End Sub

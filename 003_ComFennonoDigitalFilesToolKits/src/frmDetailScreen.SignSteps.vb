@@ -53,9 +53,10 @@ Partial Public Class frmDetailScreen
             _currPageNode = DirectCast(e.Node, PageTreeNode)
             _currPage = 1
             Try
-                Dim new_img As Image = Image.FromFile(_currPageNode.imagePath.Replace("\"c, Path.DirectorySeparatorChar))
-                _currPageCount = new_img.GetFrameCount(New Imaging.FrameDimension(new_img.FrameDimensionsList(0)))
-                _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Bitmap)
+                Using new_img As Image = Image.FromFile(_currPageNode.imagePath.Replace("\"c, Path.DirectorySeparatorChar))
+                    _currPageCount = new_img.GetFrameCount(New Imaging.FrameDimension(new_img.FrameDimensionsList(0)))
+                    _currImage = TryCast(GetSpecificPage(new_img, _currPage - 1), Bitmap)
+                End Using
             Catch
                 _currPageCount = 0
                 _currImage = Nothing
@@ -92,9 +93,10 @@ Partial Public Class frmDetailScreen
 
     ''' <summary>
     ''' 符合寬度: the zoom fits the image width to the viewer, less a vertical scroll bar and 10
-    ''' pixels, so the page scrolls only up and down. A current image is required.
+    ''' pixels, so the page scrolls only up and down. Without a current image nothing changes.
     ''' </summary>
     Private Sub buttonFit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles buttonFit.Click
+        If _currImage Is Nothing Then Return
         _currRatio = CInt((picViewer.Width - SystemInformation.VerticalScrollBarWidth - 10) * 100 / _currImage.Width)
         showThumbnailImage()
     End Sub
