@@ -95,6 +95,12 @@ Public Class AppraisalTests
         Assert.DoesNotContain("d.pdf", detail)
         ' 檔案保存年限表沒有多出的空列
         Assert.DoesNotContain("<TR />", report)
+
+        ' 2B：封裝檔所在的資料夾是唯讀的(如光碟上的)，仍當資料夾鑑定
+        File.SetAttributes(pk, FileAttributes.Directory Or FileAttributes.ReadOnly)
+        Dim outDir2 As String = NewTempDir()
+        RunProgram("2B", pk, outDir2)
+        Assert.Contains("此次鑑定報告中清查的封裝檔共有4個", ReportText(outDir2, "技術鑑定報告"))
     End Sub
 
     <Fact>

@@ -58,6 +58,23 @@ Public Class BrowseTests
         End Using
     End Sub
 
+    ''' <summary>頁面檔讀不出來：告知該檔，畫面沒有頁面，縮放不做事</summary>
+    <Fact>
+    Public Sub UnreadablePageIsToldAndZoomLeavesTheEmptyViewer()
+        Using form As New frmDetailScreen()
+            Dim dir As String = NewTempDir()
+            Dim steps As TreeView = CheckPackage(form, dir)
+            File.WriteAllText(Path.Combine(dir, "pages.tif"), "not an image")
+
+            Dim messages As List(Of String) = Answering(Sub() steps.SelectedNode = NodeNamed(steps, "簽核文稿"))
+            Assert.Contains("pages.tif", messages.Single())
+            For Each button As String In {"buttonFit", "buttonPageFit", "buttonPageHalf"}
+                Click(Find(Of Button)(form, button))
+            Next
+            Assert.Null(Find(Of Viewer)(form, "picViewer").Image)
+        End Using
+    End Sub
+
     ''' <summary>
     ''' The sticky note sits at (0,0) of page 1 and covers the 80 x 80 marker: at 200% the point
     ''' (150,150) on screen is (75,75) on the page, (170,170) is outside.

@@ -211,12 +211,27 @@ Public Class CheckTests
         Assert.DoesNotContain("簽章時間不在憑證有效期限內", xf.簽章錯誤元素ID集合.Cast(Of String))
     End Sub
 
+    ''' <summary>簽章所在節點有 URI 而沒有 Id，另有補簽人員：比對補簽憑證，檢測照常完成</summary>
+    <Fact>
+    Public Sub SignatureNodeWithUriButNoIdIsMatchedToItsCoSigner()
+        Dim signature As String = "<Signature><KeyInfo><X509Data><X509Certificate>" & Convert.ToBase64String(_ca.Signer.RawData) & "</X509Certificate></X509Data></KeyInfo></Signature>"
+        Dim pkg As String = WritePackage(NewTempDir(), "A0009", "<簽核點 URI=""#P1"">" & signature & "</簽核點><補簽人員 URI=""#P1""><補簽>" & signature & "</補簽></補簽人員>")
+        Using form As New frmDetailScreen()
+            form.Show()
+            Application.DoEvents()
+        End Using
+        Dim xf As New XMLFile(pkg, False, False)
+        Assert.Contains("此臨時憑證之補簽憑證CA不在信任名單中", xf.簽章錯誤元素ID集合.Cast(Of String))
+    End Sub
+
     <Fact>
     Public Sub J3_CommandLineWritesOneResultPerPackageAndCloses()
         Dim dir As String = NewTempDir()
         Dim good As String = WritePackage(Path.Combine(dir, "a"), "A0001")
         Dim changed As String = WritePackage(Path.Combine(dir, "b"), "A0002")
         File.AppendAllText(Path.Combine(dir, "b", "A000201.TIF"), "changed")
+        ' 列出的資料夾是唯讀的(如光碟上的)
+        File.SetAttributes(Path.Combine(dir, "b"), FileAttributes.Directory Or FileAttributes.ReadOnly)
         Dim list As String = Path.Combine(dir, "list.txt")
         File.WriteAllLines(list, {good, Path.Combine(dir, "b")})
         Dim outDir As String = Directory.CreateDirectory(Path.Combine(dir, "out")).FullName

@@ -232,7 +232,16 @@ Public Class PackagingTests
 
             Dim messages As List(Of String) = Answering(Sub() Click(Find(Of Button)(form, "btnStartEnvelop")))
 
-            Assert.Contains("詮釋資料(案卷)格式錯誤", messages.Single())
+            ' 告知一次；合式的案件詮釋資料不被說成有錯
+            Dim message As String = messages.Single()
+            Assert.Equal(1, message.Split({"詮釋資料(案卷)格式錯誤"}, StringSplitOptions.None).Length - 1)
+            Assert.DoesNotContain("詮釋資料(案件)格式錯誤", message)
+
+            ' 案卷與案件整合的詮釋資料不是合式的 XML，也在封裝前告知
+            Find(Of RadioButton)(form, "rbtAtt7_in_1").Checked = True
+            Find(Of TextBox)(form, "txtMetaDataAllinOnePath").Text = Path.Combine(dir, "case.xml")
+            messages = Answering(Sub() Click(Find(Of Button)(form, "btnStartEnvelop")))
+            Assert.Contains("詮釋資料格式錯誤", messages.Single())
         End Using
     End Sub
 
@@ -288,5 +297,12 @@ Public Class PackagingTests
         Assert.Equal("補正的案由", pkg.SelectSingleNode("//詮釋資料/案件/案由").InnerText)
         ' 選擇 SHA1 的封裝檔，簽章以 SHA1 計算，驗章通過
         Assert.Equal(0, New XMLFile(fixedDoc, False, True).xMLFile驗證結果 And EnumModule.XMLFile驗證結果.簽章錯誤)
+        ' 媒體封裝檔的加簽時間也以宣告的 SHA1 計算雜湊值
+        Dim media As New Xml.XmlDocument With {.XmlResolver = Nothing}
+        media.Load(Directory.GetFiles(Path.Combine(dir, "out"), "MEDIA_ENVE.XML", SearchOption.AllDirectories).Single())
+        Dim signTimeRef As Xml.XmlNode = media.SelectSingleNode("//Reference[@URI='#SignTime']")
+        Dim u As New Util
+        Assert.Equal(u.GetStrHash(u.GetCanonicalXML(media.SelectSingleNode("//加簽時間").OuterXml), signTimeRef.SelectSingleNode("DigestMethod/@Algorithm").Value),
+                     signTimeRef.SelectSingleNode("DigestValue").InnerText)
     End Sub
 End Class
